@@ -552,6 +552,29 @@ ExitSearch:
     End Function
 
     ''' <summary>
+    ''' Sets the Text of each collected object that has a name (HeaderText of a DataGridColumnStyle,
+    ''' named by its MappingName) where its key has a translation. The key is the name without its
+    ''' leading lower-case prefix, upper-cased: "btnQuery" gives "QUERY".
+    ''' </summary>
+    Public Shared Sub ChgTranslateName(ByVal ObjCollection As Collection, Optional ByVal LanguageMode As String = "en")
+        For Each objItem As Object In ObjCollection
+            Dim strName As String = If(TypeOf objItem Is DataGridColumnStyle, objItem.MappingName, objItem.Name)
+            Dim nPrefixLength As Integer = 0
+            Do While nPrefixLength < strName.Length AndAlso Not Char.IsUpper(strName(nPrefixLength))
+                nPrefixLength += 1
+            Loop
+            If nPrefixLength = strName.Length Then Continue For
+            Dim strText As String = ChgTranslateName(strName.Substring(nPrefixLength), LanguageMode)
+            If strText = "" Then Continue For
+            If TypeOf objItem Is DataGridColumnStyle Then
+                objItem.HeaderText = strText
+            Else
+                objItem.Text = strText
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Translate the language by input KeyValue Pair collection variable is called oKeyCollection,better to combined "PageName_ControlName" format for easy to maintain resource file
     ''' </summary>
     ''' <param name="oKeyCollection"></param>
