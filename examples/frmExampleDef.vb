@@ -1,0 +1,15 @@
+''' <summary>
+''' A definition screen on the template, with its creator and reviser filled in.
+''' </summary>
+Public Class frmExampleDef
+    Inherits frmDefTemplat
+
+    Public PrivFunNo As String = "EXP0002"
+
+    Public Sub New()
+        MyBase.New("ADMIN", Now, "ADMIN", Now)
+        Name = "frmExampleDef"
+        Text = "Part definition"
+    End Sub
+
+End Class

@@ -1,0 +1,40 @@
+Imports iMESMainMenu
+
+''' <summary>
+''' The MDI window of the example, with a menu of iMESMenuItem that opens the two screens.
+''' </summary>
+Public Class frmExampleMain
+    Inherits Form
+
+    Public Sub New()
+        Name = "frmExampleMain"
+        Text = "Example"
+        IsMdiContainer = True
+        ClientSize = New Size(1024, 640)
+        KeyPreview = True
+
+        Dim mnuScreens As New iMESMenuItem("mnuScreens", "Screens")
+        Dim mnuQuery As New iMESMenuItem("mnuPartQuery", "Part query")
+        Dim mnuDef As New iMESMenuItem("mnuPartDefinition", "Part definition")
+        AddHandler mnuQuery.Click, Sub() OpenScreen(New frmExampleQuery)
+        AddHandler mnuDef.Click, Sub() OpenScreen(New frmExampleDef)
+        mnuScreens.MenuItems.AddRange(New MenuItem() {mnuQuery, mnuDef})
+        Menu = New MainMenu(New MenuItem() {mnuScreens})
+    End Sub
+
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+        clsKit.setMDIBackColor(Me)
+        clsKit.ExeChangeResource(Me, clsGlobalVariables.gLanguageMode)
+        OpenScreen(New frmExampleQuery)
+        OpenScreen(New frmExampleDef)
+    End Sub
+
+    Private Sub OpenScreen(ByVal frm As Form)
+        frm.MdiParent = Me
+        clsKit.ExeChangeResource(frm, clsGlobalVariables.gLanguageMode)
+        clsKit.clsOnlineHelp.AddEventToForm(frm)
+        frm.Show()
+    End Sub
+
+End Class
