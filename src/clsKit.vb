@@ -274,7 +274,7 @@ Partial Public Class clsKit
             rtnString100 = "<?xml version=""1.0"" encoding=""utf-8""?>" & _
                     "<LABEL><PRINT_VAR><LABEL_TYPE>" & Label_Name & "</LABEL_TYPE>" & _
                     "<LABEL_PATH/><PRINTER_NAME>" & PrintName & "</PRINTER_NAME>" & _
-                    "<PRINTER_PORT>" & PrintPort & " </PRINTER_PORT>" & _
+                    "<PRINTER_PORT>" & PrintPort & "</PRINTER_PORT>" & _
                     "<PRINT_CNT>" & Print_Qty & "</PRINT_CNT></PRINT_VAR> "
         End If
 
@@ -1028,7 +1028,7 @@ Partial Public Class clsKit
             objRequestElement = CType(pXmlDoc.SelectSingleNode("/request/parameter"), XmlElement)
 
 
-            rtnSuccess = True
+            rtnSuccess = CombineAddXML_Add(pXmlDoc, name, type, value)
 
         Catch ex As Exception
             Throw
@@ -1175,9 +1175,9 @@ Partial Public Class clsKit
 
         Dim rtnString As String
         rtnString = Replace(strInput, """", "'")
-        rtnString = Replace(rtnString, "&amp;", "&")
         rtnString = Replace(rtnString, "&gt;", ">")
         rtnString = Replace(rtnString, "&lt;", "<")
+        rtnString = Replace(rtnString, "&amp;", "&")
         Return rtnString
 
     End Function
