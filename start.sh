@@ -5,6 +5,6 @@ set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all PATH="$PWD/stubs:$PATH"
 bash stubs/MESServer/start.sh
-trap 'bash stubs/MESServer/stop.sh' EXIT
+trap "bash '$PWD/stubs/MESServer/stop.sh'" EXIT
 cd examples/bin/Debug/net48
 if [ -n "${DISPLAY:-}" ]; then mono MESSeries.exe "$@"; else xvfb-run -a mono MESSeries.exe "$@"; fi

@@ -7,7 +7,7 @@ export MONO_IOMAP=all PATH="$PWD/stubs:$PATH"
 make -s -C stubs/user32
 dotnet build COM_Kit.slnx -nologo -v q
 bash stubs/MESServer/start.sh
-trap 'bash stubs/MESServer/stop.sh' EXIT
+trap "bash '$PWD/stubs/MESServer/stop.sh'" EXIT
 runner="$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: //')xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 cd tests/bin/Debug/net48
 xvfb-run -a mono "$runner" COMKit.Tests.dll -noshadow "$@"

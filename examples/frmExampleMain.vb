@@ -6,6 +6,8 @@ Imports iMESMainMenu
 Public Class frmExampleMain
     Inherits Form
 
+    Private ReadOnly mOnlineHelp As New clsKit.clsOnlineHelp
+
     Public Sub New()
         Name = "frmExampleMain"
         Text = "Example"
@@ -28,12 +30,13 @@ Public Class frmExampleMain
         clsKit.ExeChangeResource(Me, clsGlobalVariables.gLanguageMode)
         OpenScreen(New frmExampleQuery)
         OpenScreen(New frmExampleDef)
+        LayoutMdi(MdiLayout.TileHorizontal)
     End Sub
 
     Private Sub OpenScreen(ByVal frm As Form)
         frm.MdiParent = Me
         clsKit.ExeChangeResource(frm, clsGlobalVariables.gLanguageMode)
-        clsKit.clsOnlineHelp.AddEventToForm(frm)
+        mOnlineHelp.AddEventToForm(frm)
         frm.Show()
     End Sub
 

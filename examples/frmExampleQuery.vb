@@ -11,8 +11,7 @@ Public Class frmExampleQuery
         MyBase.New(New String() {"PART_NO", "STATUS"}, True)
         Name = "frmExampleQuery"
         Text = "Part query"
-        Size = New Size(760, 420)
-
+        
         Dim vlStatus As New Infragistics.Win.ValueList
         vlStatus.ValueListItems.Add("A", "Active")
         vlStatus.ValueListItems.Add("H", "Hold")
@@ -24,9 +23,8 @@ Public Class frmExampleQuery
         tblParts.Rows.Add("P-100", "A")
         tblParts.Rows.Add("P-200", "H")
         iugParts.Name = "iugParts"
-        iugParts.Dock = DockStyle.Fill
+        iugParts.SetBounds(12, 56, 926, 200)
         Controls.Add(iugParts)
-        iugParts.BringToFront()
         iugParts.iMESUltraGrid.DataSource = tblParts
     End Sub
 

@@ -558,6 +558,8 @@ ExitSearch:
     ''' </summary>
     Public Shared Sub ChgTranslateName(ByVal ObjCollection As Collection, Optional ByVal LanguageMode As String = "en")
         For Each objItem As Object In ObjCollection
+            ' A text editor holds data, not a caption: its name shares the key of its label.
+            If TypeOf objItem Is TextBoxBase OrElse TypeOf objItem Is Infragistics.Win.UltraWinEditors.UltraTextEditor Then Continue For
             Dim strName As String = If(TypeOf objItem Is DataGridColumnStyle, objItem.MappingName, objItem.Name)
             Dim nPrefixLength As Integer = 0
             Do While nPrefixLength < strName.Length AndAlso Not Char.IsUpper(strName(nPrefixLength))

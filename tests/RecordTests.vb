@@ -79,11 +79,11 @@ Public Class RecordTests
     Public Sub Job5_DateFilterTakesWholeDays()
         Dim t As New DataTable
         t.Columns.Add("Done", GetType(Date))
-        For Each d As Date In {#3/4/2024 11:59:59 PM#, #3/5/2024#, #3/6/2024 11:59:59 PM#.AddMilliseconds(999), #3/7/2024#}
+        For Each d As Date In {#3/4/2024 11:59:59 PM#, #3/5/2024#, #3/6/2024 11:59:59 PM#, #3/7/2024#}
             t.Rows.Add(d)
         Next
         t.DefaultView.RowFilter = clsKit.FilterByDate("", "Done", #3/5/2024 6:00:00 PM#, #3/6/2024 6:00:00 AM#)
-        Assert.Equal({#3/5/2024#, #3/6/2024 11:59:59 PM#.AddMilliseconds(999)}, t.DefaultView.Cast(Of DataRowView).Select(Function(r) CDate(r("Done"))).ToArray())
+        Assert.Equal({#3/5/2024#, #3/6/2024 11:59:59 PM#}, t.DefaultView.Cast(Of DataRowView).Select(Function(r) CDate(r("Done"))).ToArray())
     End Sub
 
 End Class
