@@ -23,26 +23,6 @@ Public Class ValueTests
         Return folder
     End Function
 
-    ' Runs a check that may show the modal frmExceptionDialog; a timer reads its lblMessage and closes it.
-    Private Shared Function WithDialog(ByVal check As Func(Of Boolean), ByRef shown As String) As Boolean
-        Dim text As String = Nothing
-        Dim timer As New Windows.Forms.Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   Dim frm As Form = Application.OpenForms("frmExceptionDialog")
-                                   If frm Is Nothing Then Return
-                                   timer.Stop()
-                                   text = frm.Controls("lblMessage").Text
-                                   frm.Close()
-                               End Sub
-        timer.Start()
-        Try
-            Return check()
-        Finally
-            timer.Dispose()
-            shown = text
-        End Try
-    End Function
-
     <Fact>
     Public Sub Job6_ConvertValues()
         Assert.Equal("1Z", clsKit.Tran10_36(71))
