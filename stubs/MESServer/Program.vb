@@ -1,6 +1,7 @@
 ' Stand-in for the MES application server's web host (IIS): this program hosts the ASMX
 ' services of this folder with ASP.NET (System.Web.Hosting) and serves them on 127.0.0.1 at
-' the port of its config file (MESServer.exe.config, appSettings "Port") through an HttpListener.
+' the port and under the folder of its config file (MESServer.exe.config, appSettings "Port" and
+' "VirtualDir") through an HttpListener.
 ' Start it from anywhere as `mono bin/MESServer.exe`; the folder above bin/ is the application.
 Imports System.Configuration
 Imports System.Net
@@ -11,10 +12,12 @@ Imports System.Web.Hosting
 Module Program
     Sub Main()
         Dim port As Integer = CInt(If(ConfigurationManager.AppSettings("Port"), "18080"))
+        Dim virtualDir As String = "/" & If(ConfigurationManager.AppSettings("VirtualDir"), "").Trim("/"c)
         Dim appDir As String = Path.GetDirectoryName(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c))
-        Dim host As Host = CType(ApplicationHost.CreateApplicationHost(GetType(Host), "/", appDir), Host)
-        host.Start(port)
-        Console.WriteLine("MESServer listening on http://127.0.0.1:" & port & "/")
+        Dim host As Host = CType(ApplicationHost.CreateApplicationHost(GetType(Host), virtualDir, appDir), Host)
+        Dim prefix As String = "http://127.0.0.1:" & port & virtualDir.TrimEnd("/"c) & "/"
+        host.Start(prefix)
+        Console.WriteLine("MESServer listening on " & prefix)
         Thread.Sleep(Timeout.Infinite)
     End Sub
 End Module
@@ -29,10 +32,10 @@ Public Class Host
         Return Nothing
     End Function
 
-    Public Sub Start(ByVal port As Integer)
+    Public Sub Start(ByVal prefix As String)
         MESData.CreateDatabase(HttpRuntime.AppDomainAppPath)
         listener = New HttpListener()
-        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        listener.Prefixes.Add(prefix)
         listener.Start()
         Dim loopThread As New Thread(AddressOf Listen) With {.IsBackground = True}
         loopThread.Start()
@@ -54,7 +57,8 @@ Public Class ListenerWorkerRequest
     Private ReadOnly body As New MemoryStream()
 
     Public Sub New(ByVal ctx As HttpListenerContext)
-        MyBase.New(ctx.Request.Url.AbsolutePath.TrimStart("/"c), ctx.Request.Url.Query.TrimStart("?"c), TextWriter.Null)
+        MyBase.New(ctx.Request.Url.AbsolutePath.Substring(HttpRuntime.AppDomainAppVirtualPath.TrimEnd("/"c).Length).TrimStart("/"c),
+                   ctx.Request.Url.Query.TrimStart("?"c), TextWriter.Null)
         Me.ctx = ctx
     End Sub
 
