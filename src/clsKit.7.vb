@@ -830,10 +830,10 @@ Partial Public Class clsKit
             Try
                 ' The method is called with exactly one argument, the XML string, so the service
                 ' method must take a single string. Invoke wraps a service fault in
-                ' TargetInvocationException, which is why the inner message is reported.
+                ' TargetInvocationException, so the inner message is reported when there is one.
                 ReturnObj = mi.Invoke(obj, New Object() {InXml})
             Catch ex As Exception
-                Throw New Exception("InvokeSrv Fail!" & vbCrLf & WebServiceURL & vbCrLf & ex.InnerException.Message)
+                Throw New Exception("InvokeSrv Fail!" & vbCrLf & WebServiceURL & vbCrLf & If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message))
             End Try
 
             ' A reply that is not a string gives Nothing.

@@ -46,6 +46,9 @@ Public Class DynamicCallTests
         Dim ex As Exception = Assert.Throws(Of Exception)(Function() clsKit.invokeWS_Dynamic(url, "LoadSysActiveModule", "<bad"))
         Assert.StartsWith("InvokeSrv Fail!" & vbCrLf & url & vbCrLf, ex.Message)
         Assert.Contains("Server was unable to process request. ---> System.Xml.XmlException", ex.Message)
+        ' No such web method: the same exception, with the local error.
+        ex = Assert.Throws(Of Exception)(Function() clsKit.invokeWS_Dynamic(url, "NoSuchMethod", ActiveModuleRequest("SYS")))
+        Assert.StartsWith("InvokeSrv Fail!" & vbCrLf & url & vbCrLf, ex.Message)
     End Sub
 
     <Fact>
