@@ -490,9 +490,9 @@ ExitSearch:
         Dim ResxFileName As String
         If LanguageMode = "" Then
 
-            ResxFileName = "MESResource"
+            ResxFileName = "mesresource"
         Else
-            ResxFileName = "MESResource" & "." & LanguageMode
+            ResxFileName = "mesresource" & "." & LanguageMode
         End If
         Dim strResourcePath As String = GetResourcePath()
         Dim rmResources As ResourceManager = ResourceManager.CreateFileBasedResourceManager(ResxFileName, strResourcePath, Nothing)
