@@ -229,8 +229,10 @@ Namespace Infragistics.Win
         Public Sub BeginInit() Implements ComponentModel.ISupportInitialize.BeginInit
             SuspendLayout()
         End Sub
+        ''' <summary>Lays the inner parts out to the designed size now, before a designer's
+        ''' caller fills them (Mono's combo text box keeps its text scrolled out of a 0-wide box).</summary>
         Public Sub EndInit() Implements ComponentModel.ISupportInitialize.EndInit
-            ResumeLayout(False)
+            ResumeLayout(True)
         End Sub
 
         Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
