@@ -12,4 +12,10 @@ Public Class frmExampleDef
         Text = "Part definition"
     End Sub
 
+    ' The screen opens with the rights that the server gives this function's controls.
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+        clsKit.ExeGroupControlPriv(Me, PrivFunNo)
+    End Sub
+
 End Class

@@ -28,6 +28,14 @@ Public Class frmExampleQuery
         iugParts.iMESUltraGrid.DataSource = tblParts
     End Sub
 
+    ' The screen opens with the rights that the server gives it: the function's controls, then
+    ' the issue control of this form.
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+        clsKit.ExeGroupControlPriv(Me, PrivFunNo)
+        clsKit.ExeIssueControl(2, Me)
+    End Sub
+
     Protected Overrides Sub btnQuery_Click(ByVal sender As Object, ByVal e As EventArgs)
         MsgBox(CombineXMLQueryCondition(), MsgBoxStyle.Information)
     End Sub
