@@ -8,6 +8,10 @@ Public Class frmExampleMain
 
     Private ReadOnly mOnlineHelp As New clsKit.clsOnlineHelp
 
+    ' The stand-in of the Windows keyboard (stubs/user32), mapped in MESSeries.exe.config.
+    Private Declare Sub keybd_event Lib "user32.dll" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As IntPtr)
+    Private Const KEYEVENTF_KEYUP As Integer = 2
+
     Public Sub New()
         Name = "frmExampleMain"
         Text = "Example"
@@ -31,6 +35,18 @@ Public Class frmExampleMain
         OpenScreen(New frmExampleQuery)
         OpenScreen(New frmExampleDef)
         LayoutMdi(MdiLayout.TileHorizontal)
+    End Sub
+
+    ' On Windows the keyboard hook sees F1 by itself; here the host hands it on (KeyPreview
+    ' brings the keys of the MDI children here).
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        MyBase.OnKeyDown(e)
+        If e.KeyCode = Keys.F1 Then keybd_event(Keys.F1, 0, 0, IntPtr.Zero)
+    End Sub
+
+    Protected Overrides Sub OnKeyUp(ByVal e As KeyEventArgs)
+        MyBase.OnKeyUp(e)
+        If e.KeyCode = Keys.F1 Then keybd_event(Keys.F1, 0, KEYEVENTF_KEYUP, IntPtr.Zero)
     End Sub
 
     Private Sub OpenScreen(ByVal frm As Form)

@@ -288,6 +288,8 @@ Partial Public Class clsKit
                                     boolCalTabIndex = True
                                 End If
 
+                                ' Skipped here as in the first pass, so that both passes count the same controls.
+                                If TypeOf CType(colCtrls(nIdx1), Control).Tag Is TagInformation.clsControlTag AndAlso Not CType(CType(colCtrls(nIdx1), Control).Tag, TagInformation.clsControlTag).UseOnlineHelp Then Continue For
                                 If TypeOf (colCtrls(nIdx1)) Is iMESUltraGrid.iMESUltraGridControl OrElse TypeOf (colCtrls(nIdx1)) Is ListView OrElse TypeOf (colCtrls(nIdx1)) Is DataGrid OrElse TypeOf (colCtrls(nIdx1)) Is TreeView OrElse TypeOf (colCtrls(nIdx1)) Is TabPage OrElse TypeOf (colCtrls(nIdx1)) Is Infragistics.Win.UltraWinTabControl.UltraTabPageControl Then
                                     nGridSeq = nGridSeq + 1
                                     ' The row was made in the first pass under this same count, so

@@ -36,10 +36,11 @@ INSERT INTO SysActiveModule VALUES ('SYS', 1);
 INSERT INTO SysActiveModule VALUES ('WIP', 1);
 INSERT INTO SysActiveModule VALUES ('RPT', 0);
 
--- Online help: which table describes a form's fields or a grid's columns.
+-- Online help: which table describes a form's fields, a grid's columns or a tab page's fields.
 CREATE TABLE SystemTableMap (ModuleNo TEXT, FormName TEXT, ControlName TEXT, TableName TEXT);
 INSERT INTO SystemTableMap VALUES ('SYS', 'FRMEXAMPLEQUERY', 'FRMEXAMPLEQUERY', '');
 INSERT INTO SystemTableMap VALUES ('SYS', 'FRMEXAMPLEQUERY', 'IUGPARTS', 'PART');
+INSERT INTO SystemTableMap VALUES ('SYS', 'FRMEXAMPLEQUERY', 'TBPPART', 'PART');
 INSERT INTO SystemTableMap VALUES ('SYS', 'FRMEXAMPLEDEF', 'FRMEXAMPLEDEF', 'PART');
 
 -- Online help: form descriptions; the form's own row (ControlName = form name) carries the
