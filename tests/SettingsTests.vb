@@ -58,10 +58,26 @@ Public Class SettingsTests
     <InlineData("Test", "", "Nosuch", "")>
     <InlineData("Production", "", "MesWebServiceHost", Nothing)>
     Public Sub Job11_AppSettings(ByVal mode As String, ByVal section As String, ByVal key As String, ByVal value As String)
-        clsGlobalVariables.gConfigFile = New Xml.XmlDocument
-        clsGlobalVariables.gSettingMode = mode
-        Assert.Equal(value, clsKit.GetAppSettings(key, section))
+        ' Under Mono a SOAP call swaps in System.Web's config system, which reads the program's
+        ' config otherwise: the program's own settings are read in a new domain, as at start.
+        Dim domain As AppDomain = AppDomain.CreateDomain("settings", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            Dim probe As AppSettingsProbe = CType(domain.CreateInstanceAndUnwrap(GetType(AppSettingsProbe).Assembly.FullName, GetType(AppSettingsProbe).FullName), AppSettingsProbe)
+            Assert.Equal(value, probe.GetAppSettings(mode, key, section))
+        Finally
+            AppDomain.Unload(domain)
+        End Try
     End Sub
+
+    Public Class AppSettingsProbe
+        Inherits MarshalByRefObject
+
+        Public Function GetAppSettings(ByVal mode As String, ByVal key As String, ByVal section As String) As String
+            clsGlobalVariables.gConfigFile = New Xml.XmlDocument
+            clsGlobalVariables.gSettingMode = mode
+            Return clsKit.GetAppSettings(key, section)
+        End Function
+    End Class
 
     <Theory>
     <InlineData("Production", "MesWebServiceHost", "127.0.0.1:18080/MES")>
