@@ -70,14 +70,6 @@ Namespace Infragistics.Win.Misc
             Invalidate()
             MyBase.OnEnabledChanged(e)
         End Sub
-        Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
-            Invalidate()
-            MyBase.OnGotFocus(e)
-        End Sub
-        Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
-            Invalidate()
-            MyBase.OnLostFocus(e)
-        End Sub
     End Class
 
     ''' <summary>A text label, aligned by its appearance.</summary>

@@ -249,14 +249,6 @@ Namespace Infragistics.Win.UltraWinEditors
             If e.KeyCode = Keys.Space Then OnClick(EventArgs.Empty)
             MyBase.OnKeyUp(e)
         End Sub
-        Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
-            Invalidate()
-            MyBase.OnGotFocus(e)
-        End Sub
-        Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
-            Invalidate()
-            MyBase.OnLostFocus(e)
-        End Sub
     End Class
 
     ''' <summary>A check box: a click toggles Checked.</summary>

@@ -707,14 +707,6 @@ Namespace Infragistics.Win.UltraWinGrid
             Return (keyData And Keys.KeyCode) = Keys.Enter OrElse MyBase.IsInputKey(keyData)
         End Function
 
-        Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
-            Invalidate()
-            MyBase.OnGotFocus(e)
-        End Sub
-        Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
-            Invalidate()
-            MyBase.OnLostFocus(e)
-        End Sub
     End Class
 
 End Namespace

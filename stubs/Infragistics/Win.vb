@@ -239,6 +239,15 @@ Namespace Infragistics.Win
             MyBase.OnTextChanged(e)
             Invalidate()
         End Sub
+        ''' <summary>A control shows whether it has the focus.</summary>
+        Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
+            Invalidate()
+            MyBase.OnGotFocus(e)
+        End Sub
+        Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
+            Invalidate()
+            MyBase.OnLostFocus(e)
+        End Sub
     End Class
 
     ''' <summary>The text box that an editor edits its text in.</summary>
