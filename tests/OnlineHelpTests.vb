@@ -107,7 +107,7 @@ Public Class OnlineHelpTests
     End Function
 
     <Fact>
-    Public Sub F1ShowsTheScreensDescriptionAndFieldsWithTheFocusedOneHighlighted()
+    Public Sub Job20_F1ShowsTheScreensDescriptionAndFieldsWithTheFocusedOneHighlighted()
         AddLabel(screen, "lblLIKE1", 0)
         Dim grid As iMESUltraGridControl = AddParts(screen, 1)
         grid.Tag = "PART_NO" ' the grid's values get a table of their own
@@ -123,7 +123,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub AControlTaggedNotForOnlineHelpIsLeftOut()
+    Public Sub Job20_AControlTaggedNotForOnlineHelpIsLeftOut()
         AddLabel(screen, "lblLIKE1", 0).Tag = New clsControlTag With {.UseOnlineHelp = False}
         AddLabel(screen, "lblSTATUS", 1)
         AddParts(screen, 2).Tag = New clsControlTag With {.UseOnlineHelp = False}
@@ -132,7 +132,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub AGridColumnsTagOverridesItsHiddenState()
+    Public Sub Job20_AGridColumnsTagOverridesItsHiddenState()
         Dim grid As UltraGrid = AddParts(screen, 0).iMESUltraGrid
         CType(grid.DataSource, DataTable).Columns.Add("CREATOR")
         CType(grid.DataSource, DataTable).Columns.Add("REVISER")
@@ -151,7 +151,7 @@ Public Class OnlineHelpTests
     <InlineData("LOT_NO", True, "iugParts: PART_NO;STATUS;DIVIDING1;LOT_NO;PART_NO")>
     <InlineData("EMPTY", True, "iugParts: PART_NO;STATUS;DIVIDING;PART_NO")>
     <InlineData("LOT_NO", False, "iugParts: PART_NO;STATUS")>
-    Public Sub AChildBandFollowsADividingRow(ByVal firstLotColumn As String, ByVal withLot As Boolean, ByVal expected As String)
+    Public Sub Job20_AChildBandFollowsADividingRow(ByVal firstLotColumn As String, ByVal withLot As Boolean, ByVal expected As String)
         Dim grid As UltraGrid = AddParts(screen, 0).iMESUltraGrid
         Dim data As New DataSet
         data.Tables.Add(CType(grid.DataSource, DataTable))
@@ -166,7 +166,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub FieldsAreListedInTabOrderLevelByLevel()
+    Public Sub Job20_FieldsAreListedInTabOrderLevelByLevel()
         AddLabel(screen, "lblREVISEDATE", 2)
         AddLabel(screen, "lblCREATEDATE", 1)
         Dim page As TabPage = AddTabPage(0)
@@ -178,7 +178,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub ASecondF1ClosesTheEarlierHelpWindow()
+    Public Sub Job20_ASecondF1ClosesTheEarlierHelpWindow()
         AddLabel(screen, "lblSTATUS", 0)
         Dim first As Form = PressF1()
 
