@@ -11,7 +11,7 @@ Public Class frmExampleQuery
         MyBase.New(New String() {"PART_NO", "STATUS"}, True)
         Name = "frmExampleQuery"
         Text = "Part query"
-        
+
         Dim vlStatus As New Infragistics.Win.ValueList
         vlStatus.ValueListItems.Add("A", "Active")
         vlStatus.ValueListItems.Add("H", "Hold")
