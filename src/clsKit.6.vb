@@ -257,12 +257,10 @@ Partial Public Class clsKit
         ' "Null" is the not-found result, the same text used as the no-user sentinel elsewhere in
         ' this region.
         Dim sOut As String = "Null"
-        ' The cached function table is used when present. The server is asked only when the table
-        ' is absent, and the answer is merged into the shared dsControl.
-        If clsGlobalVariables.dsControl.Tables(clsGlobalVariables.tblSysFunction) IsNot Nothing Then
-            If clsGlobalVariables.dsControl.Tables(clsGlobalVariables.tblSysFunction).Select("FormName = '" & FormName & "'").Length > 0 Then
-                sOut = clsGlobalVariables.dsControl.Tables(clsGlobalVariables.tblSysFunction).Select("FormName = '" & FormName & "'")(0).Item("FunctionNo").ToString
-            End If
+        ' The cached function table is used when it holds this form. Otherwise the server is asked,
+        ' and the answer is merged into the shared dsControl.
+        If clsGlobalVariables.dsControl.Tables(clsGlobalVariables.tblSysFunction) IsNot Nothing AndAlso clsGlobalVariables.dsControl.Tables(clsGlobalVariables.tblSysFunction).Select("FormName = '" & FormName & "'").Length > 0 Then
+            sOut = clsGlobalVariables.dsControl.Tables(clsGlobalVariables.tblSysFunction).Select("FormName = '" & FormName & "'")(0).Item("FunctionNo").ToString
         Else
             Dim sOutIdentity As String
             Dim tmpXMLHeader As String

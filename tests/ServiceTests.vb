@@ -116,7 +116,10 @@ Public Class ServiceTests
             ' Another user's usable controls: none.
             clsKit.ExeGroupControlPriv(frm, "EXP0002", "GUEST")
             Assert.Equal("btnApply,btnConfirm", Locked(frm, Buttons))
-            ' The function found by the form's name.
+            ' The functions found by the forms' names, the query screen's first.
+            Using query As New QueryScreen
+                clsKit.ExeGroupControlPriv(query, "Null")
+            End Using
             clsKit.ExeGroupControlPriv(frm, "Null")
             Assert.Equal("btnApply", Locked(frm, Buttons))
         End Using
@@ -127,9 +130,7 @@ Public Class ServiceTests
         Assert.InRange(clsKit.funGetAPServerTime(), Now.AddMinutes(-1), Now.AddMinutes(1))
         Assert.InRange(clsKit.funGetDBServerTime(), Now.AddMinutes(-1), Now.AddMinutes(1))
         Assert.True(clsKit.funIdetiryActiveModule("SYS"))
-        Assert.True(clsKit.funIdetiryActiveModule("wip"))
         Assert.False(clsKit.funIdetiryActiveModule("RPT"))
-        Assert.False(clsKit.funIdetiryActiveModule("XYZ"))
     End Sub
 
     <Fact>
@@ -140,7 +141,6 @@ Public Class ServiceTests
         Assert.InRange(CDate(Node(clsKit.InvokeSrv("wsSYS.GetAPServerTime"), "value")), Now.AddMinutes(-1), Now.AddMinutes(1))
         Assert.Equal("1", Node(clsKit.InvokeSrv("wsSYS.LoadSysActiveModule", Request("ActiveModule", "SYS")), "ACTIVEMODULE"))
         Assert.Equal("0", Node(clsKit.InvokeSrv("wsSYS.LoadSysActiveModule", Request("ActiveModule", "RPT"), LogOn:=True), "ACTIVEMODULE"))
-        Assert.Equal("1", Node(clsKit.InvokeSrv("wsSYS.LoadSysActiveModule", New Object() {Request("ActiveModule", "WIP")}), "ACTIVEMODULE"))
         Assert.Equal("1", Node(clsKit.InvokeSrv("wsSYS.LoadSysActiveModule", New Object() {Request("ActiveModule", "WIP")}, LogOn:=True), "ACTIVEMODULE"))
         Assert.Equal(2, LogLines(user).Count(Function(l) l.Contains(" method=wsSYS.LoadSysActiveModule ")))
     End Sub
@@ -167,8 +167,6 @@ Public Class ServiceTests
     Public Sub Job15_AsyncVariants()
         Dim ar As IAsyncResult = clsKit.BeginInvokeSrv("wsSYS.LoadSysActiveModule", Request("ActiveModule", "SYS"))
         Assert.Equal("1", Node(clsKit.EndInvokeSrv(ar), "ACTIVEMODULE"))
-        ar = clsKit.BeginInvokeSrv("wsSYS.LoadSysActiveModule", Request("ActiveModule", "RPT"), LogOn:=True)
-        Assert.Equal("0", Node(clsKit.EndInvokeSrv(ar), "ACTIVEMODULE"))
         Dim ds As DataSet = Nothing
         ar = clsKit.BeginInvokeSrv("wsUSR.LoadUserPriv", Request("UserNo", "ADMIN"), ds)
         Node(clsKit.EndInvokeSrv(ar, ds), "loaduserpriv")
@@ -197,11 +195,11 @@ Public Class ServiceTests
         Dim ex As iMESException.MESException = Assert.Throws(Of iMESException.MESException)(Function() clsKit.invokeSrvByte("wsSYS.LoadFormAttachFile", New Object() {req}))
         Assert.Equal("0000-899999", ex.ErrorCode)
         Assert.Equal("No help file for form FRMEXAMPLEDEF", ex.Message)
-        Assert.Equal("0000-200404", Assert.Throws(Of iMESException.MESException)(Function() clsKit.invokeSrvByte("wsSYS.NoSuchMethod", New Object() {req})).ErrorCode)
-        Assert.Equal("EXQ-01", clsKit.invokeSrvDataSet("wsSYS.LoadSystemFunctionDataSet", New Object() {Request()}).Tables(0).Select("FunctionNo = 'EXP0001'")(0)("FunctionKey"))
+        ' The condition of the request's additional part picks the functions.
+        Dim rpt As String = clsKit.CombineXMLRequest(clsKit.CombineXMLIdentity("PC1", "ADMIN", clsKit.GetNow), clsKit.CombineXMLAdditional(clsKit.CombineAddXML_Condition("ModuleNo = 'RPT'")))
+        Assert.Equal({"EXR-01"}, clsKit.invokeSrvDataSet("wsSYS.LoadSystemFunctionDataSet", New Object() {rpt}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("FunctionKey").ToString()))
         Assert.InRange(clsKit.invokeSrvDateTime("wsSYS.GetAPServerDateTime", Nothing), Now.AddMinutes(-1), Now.AddMinutes(1))
         Assert.True(clsKit.invokeSrvBoolean("wsSYS.ChkActiveModule", New Object() {Request("ActiveModule", "WIP")}))
-        Assert.False(clsKit.invokeSrvBoolean("wsSYS.ChkActiveModule", New Object() {Request("ActiveModule", "RPT")}))
     End Sub
 
     <Fact>

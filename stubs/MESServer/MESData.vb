@@ -1,6 +1,6 @@
 ' Stand-in for the MES application server's data layer: the database (SQLite in memory, made
 ' at start from MESServer.sql), the reading of the request XML that the client library builds
-' (<request><identity>…</identity><parameter>…</parameter><additional>…</additional></request>)
+' (<request><identity>…</identity><parameter>…<additional>…</additional></parameter></request>)
 ' and the reply XML that it parses (<response><result>success</result><returnvalue>…) or a
 ' failure (<result>fail</result> with code, sysmsg, mesmsg and stack).
 Imports System.IO.Packaging
@@ -98,7 +98,7 @@ Public Module MESData
         End Function
 
         Public Function Condition() As String
-            Return Text("/request/additional/condition")
+            Return Text("/request/parameter/additional/condition")
         End Function
     End Class
 
