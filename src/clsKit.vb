@@ -274,7 +274,7 @@ Partial Public Class clsKit
             rtnString100 = "<?xml version=""1.0"" encoding=""utf-8""?>" & _
                     "<LABEL><PRINT_VAR><LABEL_TYPE>" & Label_Name & "</LABEL_TYPE>" & _
                     "<LABEL_PATH/><PRINTER_NAME>" & PrintName & "</PRINTER_NAME>" & _
-                    "<PRINTER_PORT>" & PrintPort & "</PRINTER_PORT>" & _
+                    "<PRINTER_PORT>" & PrintPort & " </PRINTER_PORT>" & _
                     "<PRINT_CNT>" & Print_Qty & "</PRINT_CNT></PRINT_VAR> "
         End If
 

@@ -45,7 +45,7 @@ Public Class RequestXmlTests
         Dim var As String = clsKit.CombineXMLParameter_Label("LotNo", "A1") & clsKit.CombineXMLParameter_Label("Spec")
         Assert.Equal(head & "<PRINTER_NAME/><PRINTER_PORT/><PRINT_CNT>2</PRINT_CNT></PRINT_VAR> <VAR><LOTNO>A1</LOTNO><SPEC>  </SPEC></VAR></LABEL>",
             clsKit.CombineXMLRequest_Label("FG", 2, var, "", ""))
-        Assert.Equal(head & "<PRINTER_NAME>LQP</PRINTER_NAME><PRINTER_PORT>LPT1:</PRINTER_PORT><PRINT_CNT>1</PRINT_CNT></PRINT_VAR> </LABEL>",
+        Assert.Equal(head & "<PRINTER_NAME>LQP</PRINTER_NAME><PRINTER_PORT>LPT1: </PRINTER_PORT><PRINT_CNT>1</PRINT_CNT></PRINT_VAR> </LABEL>",
             clsKit.CombineXMLRequest_Label("FG", 1, "", "LQP", "LPT1:"))
     End Sub
 
