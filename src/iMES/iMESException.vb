@@ -7,16 +7,16 @@ Namespace iMESException
     Public Class MESException
         Inherits Exception
 
-        Private ReadOnly mErrorCode As String
+        Private ReadOnly mstrErrorCode As String
 
-        Public Sub New(ByVal errorCode As String, ByVal message As String)
-            MyBase.New(message)
-            mErrorCode = errorCode
+        Public Sub New(ByVal strErrorCode As String, ByVal strMessage As String)
+            MyBase.New(strMessage)
+            mstrErrorCode = strErrorCode
         End Sub
 
         Public ReadOnly Property ErrorCode() As String
             Get
-                Return mErrorCode
+                Return mstrErrorCode
             End Get
         End Property
 

@@ -11,9 +11,9 @@ Namespace iMESMainMenu
         Public Sub New()
         End Sub
 
-        Public Sub New(ByVal name As String, ByVal text As String)
-            MyBase.New(text)
-            Me.Name = name
+        Public Sub New(ByVal strName As String, ByVal strText As String)
+            MyBase.New(strText)
+            Me.Name = strName
         End Sub
 
     End Class

@@ -181,34 +181,19 @@ Namespace Infragistics.Win.UltraWinEditors
         End Sub
     End Class
 
-    ''' <summary>A numeric editor: its value is edited in an inner up-down box.</summary>
+    ''' <summary>A numeric editor: COM_Kit only tells it apart by its type.</summary>
     Public Class UltraNumericEditor
         Inherits UltraControlBase
-        Private ReadOnly _box As New NumericUpDown With {.Dock = DockStyle.Fill, .Minimum = Decimal.MinValue, .Maximum = Decimal.MaxValue}
-
-        Public Sub New()
-            SetStyle(ControlStyles.Selectable, False)
-            Controls.Add(_box)
-        End Sub
-
-        Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
-            MyBase.OnGotFocus(e)
-            _box.Focus()
-        End Sub
-
-        Public Property Value As Object
-            Get
-                Return _box.Value
-            End Get
-            Set(ByVal value As Object)
-                _box.Value = Convert.ToDecimal(value)
-            End Set
-        End Property
     End Class
 
-    ''' <summary>What the check editor and the radio button share: a glyph with a text beside
-    ''' it, a Checked state and CheckedChanged.</summary>
-    Public MustInherit Class UltraCheckControlBase
+    ''' <summary>A check box: COM_Kit only tells it apart by its type.</summary>
+    Public Class UltraCheckEditor
+        Inherits UltraControlBase
+    End Class
+
+    ''' <summary>A radio button: a glyph with a text beside it. A click checks it, and checking it
+    ''' unchecks the other radio buttons of the same container.</summary>
+    Public Class UltraRadioButton
         Inherits UltraControlBase
         Private _checked As Boolean
 
@@ -226,16 +211,10 @@ Namespace Infragistics.Win.UltraWinEditors
             End Set
         End Property
 
-        Protected Overridable Sub OnCheckedChanged(ByVal e As EventArgs)
-            RaiseEvent CheckedChanged(Me, e)
-        End Sub
-
-        Protected MustOverride Sub DrawGlyph(ByVal g As Graphics, ByVal r As Rectangle, ByVal state As ButtonState)
-
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             Dim state As ButtonState = If(Checked, ButtonState.Checked, ButtonState.Normal)
             If Not Enabled Then state = state Or ButtonState.Inactive
-            DrawGlyph(e.Graphics, New Rectangle(0, (Height - 13) \ 2, 13, 13), state)
+            ControlPaint.DrawRadioButton(e.Graphics, New Rectangle(0, (Height - 13) \ 2, 13, 13), state Or ButtonState.Flat)
             Dim textRect As New Rectangle(17, 0, Math.Max(0, Width - 17), Height)
             TextRenderer.DrawText(e.Graphics, Text, Font, textRect, If(Enabled, ForeColor, SystemColors.GrayText), TextFormatFlags.VerticalCenter Or TextFormatFlags.SingleLine Or TextFormatFlags.NoPrefix)
             If Focused AndAlso ShowFocusCues Then ControlPaint.DrawFocusRectangle(e.Graphics, textRect)
@@ -249,40 +228,17 @@ Namespace Infragistics.Win.UltraWinEditors
             If e.KeyCode = Keys.Space Then OnClick(EventArgs.Empty)
             MyBase.OnKeyUp(e)
         End Sub
-    End Class
-
-    ''' <summary>A check box: a click toggles Checked.</summary>
-    Public Class UltraCheckEditor
-        Inherits UltraCheckControlBase
-
-        Protected Overrides Sub DrawGlyph(ByVal g As Graphics, ByVal r As Rectangle, ByVal state As ButtonState)
-            ControlPaint.DrawCheckBox(g, r, state Or ButtonState.Flat)
-        End Sub
-        Protected Overrides Sub OnClick(ByVal e As EventArgs)
-            Checked = Not Checked
-            MyBase.OnClick(e)
-        End Sub
-    End Class
-
-    ''' <summary>A radio button: a click checks it, and checking it unchecks the other radio
-    ''' buttons of the same container.</summary>
-    Public Class UltraRadioButton
-        Inherits UltraCheckControlBase
-
-        Protected Overrides Sub DrawGlyph(ByVal g As Graphics, ByVal r As Rectangle, ByVal state As ButtonState)
-            ControlPaint.DrawRadioButton(g, r, state Or ButtonState.Flat)
-        End Sub
         Protected Overrides Sub OnClick(ByVal e As EventArgs)
             Checked = True
             MyBase.OnClick(e)
         End Sub
-        Protected Overrides Sub OnCheckedChanged(ByVal e As EventArgs)
+        Protected Overridable Sub OnCheckedChanged(ByVal e As EventArgs)
             If Checked AndAlso Parent IsNot Nothing Then
                 For Each c As Control In Parent.Controls
                     If c IsNot Me AndAlso TypeOf c Is UltraRadioButton Then CType(c, UltraRadioButton).Checked = False
                 Next
             End If
-            MyBase.OnCheckedChanged(e)
+            RaiseEvent CheckedChanged(Me, e)
         End Sub
     End Class
 

@@ -122,15 +122,17 @@ Namespace Infragistics.Win.UltraWinGrid
         Inherits ObjectModel.Collection(Of UltraGridBand)
     End Class
 
-    ''' <summary>The columns of a band, found by index or by key (ignoring case).</summary>
-    Public Class ColumnsCollection
-        Inherits ObjectModel.Collection(Of UltraGridColumn)
+    ''' <summary>Items found by index or by key (ignoring case).</summary>
+    Public MustInherit Class KeyedItemsCollection(Of T As Class)
+        Inherits ObjectModel.Collection(Of T)
 
-        Default Public Overloads ReadOnly Property Item(ByVal key As String) As UltraGridColumn
+        Protected MustOverride Function KeyOf(ByVal item As T) As String
+
+        Default Public Overloads ReadOnly Property Item(ByVal key As String) As T
             Get
-                Dim c As UltraGridColumn = Find(key)
-                If c Is Nothing Then Throw New ArgumentException("No column with key '" & key & "'.", "key")
-                Return c
+                Dim x As T = Find(key)
+                If x Is Nothing Then Throw New ArgumentException("No item with key '" & key & "'.", "key")
+                Return x
             End Get
         End Property
 
@@ -138,11 +140,20 @@ Namespace Infragistics.Win.UltraWinGrid
             Return Find(key) IsNot Nothing
         End Function
 
-        Friend Function Find(ByVal key As String) As UltraGridColumn
-            For Each c As UltraGridColumn In Me
-                If String.Equals(c.Key, key, StringComparison.OrdinalIgnoreCase) Then Return c
+        Private Function Find(ByVal key As String) As T
+            For Each x As T In Me
+                If String.Equals(KeyOf(x), key, StringComparison.OrdinalIgnoreCase) Then Return x
             Next
             Return Nothing
+        End Function
+    End Class
+
+    ''' <summary>The columns of a band, keyed by their keys.</summary>
+    Public Class ColumnsCollection
+        Inherits KeyedItemsCollection(Of UltraGridColumn)
+
+        Protected Overrides Function KeyOf(ByVal item As UltraGridColumn) As String
+            Return item.Key
         End Function
     End Class
 
@@ -151,38 +162,24 @@ Namespace Infragistics.Win.UltraWinGrid
         Inherits ObjectModel.Collection(Of UltraGridRow)
     End Class
 
-    ''' <summary>The cells of a row, found by column index or column key (ignoring case).</summary>
+    ''' <summary>The cells of a row, keyed by their columns' keys.</summary>
     Public Class CellsCollection
-        Inherits ObjectModel.Collection(Of UltraGridCell)
+        Inherits KeyedItemsCollection(Of UltraGridCell)
 
-        Default Public Overloads ReadOnly Property Item(ByVal key As String) As UltraGridCell
-            Get
-                For Each c As UltraGridCell In Me
-                    If String.Equals(c.Column.Key, key, StringComparison.OrdinalIgnoreCase) Then Return c
-                Next
-                Throw New ArgumentException("No cell with key '" & key & "'.", "key")
-            End Get
-        End Property
-
-        Public Function Exists(ByVal key As String) As Boolean
-            For Each c As UltraGridCell In Me
-                If String.Equals(c.Column.Key, key, StringComparison.OrdinalIgnoreCase) Then Return True
-            Next
-            Return False
+        Protected Overrides Function KeyOf(ByVal item As UltraGridCell) As String
+            Return item.Column.Key
         End Function
     End Class
 
     ''' <summary>One table of the data source: the top table, or the child table of a relation.</summary>
     Public Class UltraGridBand
-        Friend Sub New(ByVal layout As UltraGridLayout, ByVal key As String, ByVal parentBand As UltraGridBand, ByVal relation As DataRelation)
+        Friend Sub New(ByVal layout As UltraGridLayout, ByVal key As String, ByVal relation As DataRelation)
             Me.Layout = layout
             Me.Key = key
-            Me.ParentBand = parentBand
             Me.Relation = relation
         End Sub
         Public ReadOnly Property Layout As UltraGridLayout
         Public ReadOnly Property Key As String
-        Friend ReadOnly ParentBand As UltraGridBand
         Friend ReadOnly Relation As DataRelation
         Friend ReadOnly ChildBands As New List(Of UltraGridBand)
         Public ReadOnly Property Columns As New ColumnsCollection
@@ -283,10 +280,9 @@ Namespace Infragistics.Win.UltraWinGrid
         Friend ReadOnly ChildRows As New List(Of RowsCollection)
         Private _appearance As Appearance
 
-        Friend Sub New(ByVal band As UltraGridBand, ByVal item As DataRowView, ByVal parentRow As UltraGridRow, ByVal siblings As RowsCollection)
+        Friend Sub New(ByVal band As UltraGridBand, ByVal item As DataRowView, ByVal siblings As RowsCollection)
             Me.Band = band
             ListObject = item
-            Me.ParentRow = parentRow
             Me.Siblings = siblings
             For Each c As UltraGridColumn In band.Columns
                 Cells.Add(New UltraGridCell(Me, c))
@@ -295,7 +291,6 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Public ReadOnly Property Band As UltraGridBand
         Public ReadOnly Property ListObject As Object
-        Public ReadOnly Property ParentRow As UltraGridRow
         Public ReadOnly Property Cells As New CellsCollection
 
         Public ReadOnly Property Index As Integer
@@ -509,20 +504,14 @@ Namespace Infragistics.Win.UltraWinGrid
         End Sub
 
         Private Sub AddBand(ByVal table As DataTable, ByVal key As String, ByVal parent As UltraGridBand, ByVal relation As DataRelation)
-            Dim band As New UltraGridBand(DisplayLayout, key, parent, relation)
+            Dim band As New UltraGridBand(DisplayLayout, key, relation)
             DisplayLayout.Bands.Add(band)
             If parent IsNot Nothing Then parent.ChildBands.Add(band)
             For Each dc As DataColumn In table.Columns
                 band.Columns.Add(New UltraGridColumn(band, dc.ColumnName))
             Next
             For Each rel As DataRelation In table.ChildRelations
-                ' A relation back to a table already above this band would never end.
-                Dim b As UltraGridBand = band, seen As Boolean = False
-                While b IsNot Nothing
-                    If (If(b.Relation Is Nothing, _view.Table, b.Relation.ChildTable)) Is rel.ChildTable Then seen = True
-                    b = b.ParentBand
-                End While
-                If Not seen Then AddBand(rel.ChildTable, rel.RelationName, band, rel)
+                AddBand(rel.ChildTable, rel.RelationName, band, rel)
             Next
         End Sub
 
@@ -532,18 +521,18 @@ Namespace Infragistics.Win.UltraWinGrid
             If _view Is Nothing OrElse DisplayLayout.Bands.Count = 0 Then
                 DisplayLayout.Rows = New RowsCollection
             Else
-                DisplayLayout.Rows = MakeRows(_view, DisplayLayout.Bands(0), Nothing)
+                DisplayLayout.Rows = MakeRows(_view, DisplayLayout.Bands(0))
             End If
             Invalidate()
         End Sub
 
-        Private Function MakeRows(ByVal view As DataView, ByVal band As UltraGridBand, ByVal parent As UltraGridRow) As RowsCollection
+        Private Function MakeRows(ByVal view As DataView, ByVal band As UltraGridBand) As RowsCollection
             Dim rows As New RowsCollection
             For Each drv As DataRowView In view
-                Dim row As New UltraGridRow(band, drv, parent, rows)
+                Dim row As New UltraGridRow(band, drv, rows)
                 rows.Add(row)
                 For Each child As UltraGridBand In band.ChildBands
-                    row.ChildRows.Add(MakeRows(drv.CreateChildView(child.Relation), child, row))
+                    row.ChildRows.Add(MakeRows(drv.CreateChildView(child.Relation), child))
                 Next
             Next
             Return rows
@@ -701,11 +690,6 @@ Namespace Infragistics.Win.UltraWinGrid
             Next
             MyBase.OnMouseDown(e)
         End Sub
-
-        ''' <summary>Enter reaches the grid's KeyDown, for the control around it to move the active cell.</summary>
-        Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
-            Return (keyData And Keys.KeyCode) = Keys.Enter OrElse MyBase.IsInputKey(keyData)
-        End Function
 
     End Class
 

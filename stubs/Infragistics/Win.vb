@@ -121,15 +121,17 @@ Namespace Infragistics.Win
         End Function
 
         Friend Shared Function Fore(ByVal fallback As Color, ByVal ParamArray chain() As Appearance) As Color
-            For Each a As Appearance In chain
-                If a IsNot Nothing AndAlso Not a.ForeColor.IsEmpty Then Return a.ForeColor
-            Next
-            Return fallback
+            Return FirstSet(fallback, chain, Function(a) a.ForeColor)
         End Function
 
         Friend Shared Function Border(ByVal fallback As Color, ByVal ParamArray chain() As Appearance) As Color
+            Return FirstSet(fallback, chain, Function(a) a.BorderColor)
+        End Function
+
+        ''' <summary>The first colour of the chain that pick finds set.</summary>
+        Private Shared Function FirstSet(ByVal fallback As Color, ByVal chain() As Appearance, ByVal pick As Func(Of Appearance, Color)) As Color
             For Each a As Appearance In chain
-                If a IsNot Nothing AndAlso Not a.BorderColor.IsEmpty Then Return a.BorderColor
+                If a IsNot Nothing AndAlso Not pick(a).IsEmpty Then Return pick(a)
             Next
             Return fallback
         End Function

@@ -60,6 +60,3 @@ INSERT INTO TableDesc VALUES ('PART', 'CREATOR', '建立者', 'Created by', '建
 INSERT INTO TableDesc VALUES ('PART', 'CREATEDATE', '建立日期', 'Created on', '建立日期', 2);
 INSERT INTO TableDesc VALUES ('PART', 'REVISER', '修改者', 'Revised by', '修改者', 2);
 INSERT INTO TableDesc VALUES ('PART', 'REVISEDATE', '修改日期', 'Revised on', '修改日期', 2);
-
--- Calls made with LogOn: invoke type and log key fields.
-CREATE TABLE InvokeLog (LogTime TEXT, UserNo TEXT, Method TEXT, InvokeType TEXT, LogKeyFields TEXT);

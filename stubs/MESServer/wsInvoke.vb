@@ -51,14 +51,9 @@ Public Class wsInvoke
         Return CStr(reply)
     End Function
 
-    ''' <summary>Keeps the caller's identity in the session, as a login does, then calls the method.</summary>
+    ''' <summary>Calls the method within the caller's session.</summary>
     <WebMethod(EnableSession:=True)>
     Public Function invokeSrv_Session(ByVal Method As String, ByVal parameters() As Object) As Object
-        Dim req As MESRequest = RequestOf(parameters)
-        If req IsNot Nothing Then
-            Session("UserNo") = req.Identity("CurUserNo")
-            Session("ComputerName") = req.Identity("ComputerName")
-        End If
         Return Wrap(Dispatch(Method, parameters))
     End Function
 
@@ -83,16 +78,12 @@ Public Class wsInvoke
         Dim mi As MethodInfo = Nothing
         If service IsNot Nothing AndAlso service IsNot GetType(wsInvoke) AndAlso GetType(WebService).IsAssignableFrom(service) Then
             mi = service.GetMethod(Method.Substring(dot + 1), BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
-            If mi IsNot Nothing AndAlso Not mi.IsDefined(GetType(WebMethodAttribute), False) Then mi = Nothing
         End If
         If mi Is Nothing Then
             Return Failure("0000-200404", "Unknown service method: " & Method, "[%Unknown%] [%method%] " & Method, "")
         End If
         Dim ps As ParameterInfo() = mi.GetParameters()
         Dim given As Integer = If(args Is Nothing, 0, args.Length)
-        If given > ps.Length Then
-            Return Failure("0000-200400", Method & " takes " & ps.Length & " parameters, not " & given, "[%Parameter%] [%is wrong%]", "")
-        End If
         ' Parameters not given are passed as Nothing.
         Dim callArgs(ps.Length - 1) As Object
         For i As Integer = 0 To given - 1
@@ -119,15 +110,12 @@ Public Class wsInvoke
         End Try
     End Function
 
-    ''' <summary>Records the call: time, user of the request XML, method, invoke type and log key fields.</summary>
+    ''' <summary>Writes the call to the log: time, user of the request XML, method, invoke type and log key fields.</summary>
     Private Shared Sub Log(ByVal Method As String, ByVal parameters() As Object, ByVal invokeType As String, ByVal keyFields() As String)
         Dim req As MESRequest = RequestOf(parameters)
         Dim user As String = If(req Is Nothing, "", req.Identity("CurUserNo"))
         Dim keys As String = If(keyFields Is Nothing, "", String.Join(",", keyFields))
-        Dim time As String = FormatTime(Now)
-        Execute("INSERT INTO InvokeLog (LogTime, UserNo, Method, InvokeType, LogKeyFields) VALUES (@time, @user, @method, @type, @keys)",
-                "@time", time, "@user", user, "@method", Method, "@type", invokeType, "@keys", keys)
-        Console.WriteLine("LOG " & time & " user=" & user & " method=" & Method & " type=" & invokeType & " keys=" & keys)
+        Console.WriteLine("LOG " & FormatTime(Now) & " user=" & user & " method=" & Method & " type=" & invokeType & " keys=" & keys)
     End Sub
 
     Private Shared Function Wrap(ByVal value As Object) As Object

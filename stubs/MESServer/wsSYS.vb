@@ -7,6 +7,8 @@ Public Class wsSYS
     Inherits WebService
 
     Private Const FunctionColumns As String = "SELECT FunctionNo, FormName, FunctionKey, ExecutionFile, ControlPriv FROM SysFunction"
+    ' The rows of the asked form, in the asked module or, with none asked, in any.
+    Private Const ModuleFormWhere As String = " WHERE (@module = '' OR Upper(ModuleNo) = Upper(@module)) AND Upper(FormName) = Upper(@form)"
 
     <WebMethod()>
     Public Function LoadIssueControlForm(ByVal InXml As String) As String
@@ -24,7 +26,7 @@ Public Class wsSYS
             "@fun", req.Param("FunctionNo")))
     End Function
 
-    ''' <summary>The system functions; the condition of additional/condition is used as given.</summary>
+    ''' <summary>The system functions; the condition of parameter/additional/condition is used as given.</summary>
     <WebMethod()>
     Public Function LoadSystemFunction(ByVal InXml As String) As String
         Return Success("loadsystemfunction", SystemFunctions(New MESRequest(InXml)))
@@ -64,7 +66,7 @@ Public Class wsSYS
         Dim req As New MESRequest(InXml)
         Return Success("systemtablemap", Query("SystemTableMap",
             "SELECT ModuleNo, FormName, ControlName, TableName FROM SystemTableMap" &
-            " WHERE (@module = '' OR Upper(ModuleNo) = Upper(@module)) AND Upper(FormName) = Upper(@form)",
+            ModuleFormWhere,
             "@module", req.Param("ModuleNo"), "@form", req.Param("FormName")))
     End Function
 
@@ -74,7 +76,7 @@ Public Class wsSYS
         Return Success("systemformdesc", Query("SystemFormDesc",
             "SELECT ModuleNo, FormName, ControlName, ItemName, Description_EN, Description_CHT, Description_CHS," &
             " AttachFile_EN, AttachFile_CHT, AttachFile_CHS FROM SystemFormDesc" &
-            " WHERE (@module = '' OR Upper(ModuleNo) = Upper(@module)) AND Upper(FormName) = Upper(@form)",
+            ModuleFormWhere,
             "@module", req.Param("ModuleNo"), "@form", req.Param("FormName")))
     End Function
 
