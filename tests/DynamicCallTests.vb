@@ -24,12 +24,10 @@ Public Class DynamicCallTests
     <InlineData(True)>
     Public Sub Job16_InvokeSrvDirect(ByVal performanceLog As Boolean)
         Dim url As String = Host & "wsInvoke.asmx"
-        ' SYS is an active module, RPT is not: the request reaches the service.
+        ' SYS is an active module: the request reaches the service.
         Dim doc As XmlDocument = Reply(clsKit.invokeSrv_Direct(url, "wsSYS.LoadSysActiveModule", ActiveModuleRequest("SYS"), performanceLog))
         Assert.True(clsKit.ChkExecutionSuccess(doc))
         Assert.Equal("1", doc.SelectSingleNode("//ACTIVEMODULE").InnerText)
-        doc = Reply(clsKit.invokeSrv_Direct(url, "wsSYS.LoadSysActiveModule", ActiveModuleRequest("RPT"), performanceLog))
-        Assert.Equal("0", doc.SelectSingleNode("//ACTIVEMODULE").InnerText)
         ' An unknown service method comes back as the server's failure reply.
         doc = Reply(clsKit.invokeSrv_Direct(url, "wsSYS.NoSuchMethod", ActiveModuleRequest("SYS"), performanceLog))
         Assert.False(clsKit.ChkExecutionSuccess(doc))

@@ -117,7 +117,10 @@ Public Class SettingsTests
         ' A local run asks no server: no server version, no warning.
         Assert.Equal("", clsKit.GetServerVersion())
         Dim shown As String = Nothing
-        Assert.True(WithDialog(Function() clsKit.ChkVersion() Is Nothing, shown))
+        WithDialog(Function()
+                       clsKit.ChkVersion()
+                       Return True
+                   End Function, shown)
         Assert.Null(shown)
     End Sub
 

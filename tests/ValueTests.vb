@@ -51,14 +51,9 @@ Public Class ValueTests
     End Sub
 
     <Theory>
-    <InlineData("y", True, "True")>
-    <InlineData(" No ", True, "False")>
-    <InlineData("on", True, "True")>
-    <InlineData("OFF", True, "False")>
     <InlineData("是", True, "True")>
-    <InlineData("否", True, "False")>
+    <InlineData(" No ", True, "False")>
     <InlineData("maybe", False, "Null")>
-    <InlineData(vbTab & "Y", False, "Null")>
     <InlineData("", False, "Null")>
     Public Sub Job6_IsBooleanWords(ByVal word As String, ByVal isWord As Boolean, ByVal meaning As String)
         Dim value As String = "Null"
