@@ -141,7 +141,7 @@ Namespace wsInvoke
             Return sent
         End Function
 
-        Private Shared Function Unwrap(ByVal result As Object) As Object
+        Friend Shared Function Unwrap(ByVal result As Object) As Object
             If TypeOf result Is DataHolder Then
                 Dim holder As DataHolder = result
                 If holder.DataSet IsNot Nothing Then Return holder.DataSet
@@ -188,9 +188,7 @@ Namespace wsInvoke
         Public ReadOnly Property Result() As Object
             Get
                 Me.RaiseExceptionIfNecessary()
-                Dim value As Object = Me.results(0)
-                If TypeOf value Is DataHolder Then value = If(CType(value, DataHolder).DataSet, CType(value, DataHolder).DataTable)
-                Return value
+                Return wsInvoke.Unwrap(Me.results(0))
             End Get
         End Property
     End Class

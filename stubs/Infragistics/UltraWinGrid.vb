@@ -646,13 +646,13 @@ Namespace Infragistics.Win.UltraWinGrid
                     End Using
                     If active Then g.FillPolygon(SystemBrushes.ControlText, {New Point(x + 5, y + rh \ 2 - 4), New Point(x + 9, y + rh \ 2), New Point(x + 5, y + rh \ 2 + 4)})
                 End If
+                Dim back As Color = Win.Appearance.Back(Color.Empty, row.AppearanceIfSet, o.RowAppearance, o.CellAppearance)
+                Dim fore As Color = Win.Appearance.Fore(ForeColor, row.AppearanceIfSet, o.RowAppearance, o.CellAppearance)
+                If active Then back = SystemColors.Highlight : fore = SystemColors.HighlightText
                 cx = x + selector
                 For Each c As UltraGridColumn In cols
                     Dim r As New Rectangle(cx, y, c.Width, rh)
                     cells.Add(New KeyValuePair(Of Rectangle, UltraGridColumn)(r, c))
-                    Dim back As Color = Win.Appearance.Back(Color.Empty, row.AppearanceIfSet, o.RowAppearance, o.CellAppearance)
-                    Dim fore As Color = Win.Appearance.Fore(ForeColor, row.AppearanceIfSet, o.RowAppearance, o.CellAppearance)
-                    If active Then back = SystemColors.Highlight : fore = SystemColors.HighlightText
                     If Not back.IsEmpty Then
                         Using b As New SolidBrush(back)
                             g.FillRectangle(b, r)
