@@ -314,6 +314,9 @@ Partial Public Class clsKit
             g.DrawLine(borderPen, New Point(rect.X +
                box.Padding.Left + CInt(strSize.Width), rect.Y),
                New Point(rect.X + rect.Width, rect.Y))
+            txtBrush.Dispose()
+            borderPen.Dispose()
+            borderBrush.Dispose()
         End If
     End Sub
 #End Region
@@ -441,10 +444,10 @@ Partial Public Class clsKit
         Dim strValue As String = String.Empty
         Try
             If clsGlobalVariables.gConfigFile IsNot Nothing AndAlso clsGlobalVariables.gConfigFile.BaseURI <> "" Then
-                ' If gSettingMode names a node not under Environment, SelectSingleNode gives
-                ' Nothing and this line throws to the caller. Keys are placed into XPath
-                ' unescaped, so a key must not contain a single quote.
-                If Not IsNothing(clsGlobalVariables.gConfigFile.GetElementsByTagName("//Environment")) AndAlso clsGlobalVariables.gSettingMode <> "" AndAlso (Not IsNothing(clsGlobalVariables.gConfigFile.SelectSingleNode("//Environment/" & clsGlobalVariables.gSettingMode).Attributes(key))) Then
+                ' If gSettingMode names a node not under Environment, appSettings is read
+                ' instead. Keys are placed into XPath unescaped, so a key must not contain a
+                ' single quote.
+                If Not IsNothing(clsGlobalVariables.gConfigFile.GetElementsByTagName("//Environment")) AndAlso clsGlobalVariables.gSettingMode <> "" AndAlso (Not IsNothing(clsGlobalVariables.gConfigFile.SelectSingleNode("//Environment/" & clsGlobalVariables.gSettingMode)?.Attributes(key))) Then
                     strValue = clsGlobalVariables.gConfigFile.SelectSingleNode("//Environment/" & clsGlobalVariables.gSettingMode).Attributes(key).Value.ToString
                 Else
                     If IsNothing(clsGlobalVariables.gConfigFile.SelectSingleNode("//appSettings/add[@key='" & key & "']")) Then
@@ -470,8 +473,8 @@ Partial Public Class clsKit
                     objBaseClientReleasePath.Load(clsGlobalVariables.gConfigFileFullName)
 
                     ' Here the mode node is searched anywhere in the file, not only under
-                    ' Environment.
-                    If IsNothing(objBaseClientReleasePath.SelectSingleNode("//" & clsGlobalVariables.gSettingMode).Attributes(key)) Then
+                    ' Environment. No mode, or no such node, falls back to appSettings.
+                    If clsGlobalVariables.gSettingMode = "" OrElse IsNothing(objBaseClientReleasePath.SelectSingleNode("//" & clsGlobalVariables.gSettingMode)?.Attributes(key)) Then
                         If IsNothing(objBaseClientReleasePath.SelectSingleNode("//appSettings/add[@key='" & key & "']")) Then
                             strValue = ""
                         Else

@@ -307,7 +307,7 @@ Partial Public Class clsKit
         End If
 
         '假如沒有設定任何控制項, 則所有控制項為唯讀
-        If objDs.Tables(0) Is Nothing Then
+        If objDs.Tables.Count = 0 Then
             funIssueControl_ReadOnly(colControl)
             Exit Function
         End If
@@ -532,6 +532,7 @@ Partial Public Class clsKit
             sMesCode = ""
         End Try
 
+        rm.ReleaseAllResources()
         rm = Nothing
 
         Dim tmpName As String = ""

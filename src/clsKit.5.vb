@@ -263,8 +263,10 @@ Partial Public Class clsKit
             Dim bb As [Byte]() = ms.GetBuffer()
             Dim utd8 As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
             Dim cc As [Char]() = New [Char](bb.Length) {}
-            utd8.GetChars(bb, 2, bb.Length - 2, cc, 0)
-            strReturn = New [String](cc)
+            ' The three bytes of the UTF-8 BOM are skipped, and only the written part of the
+            ' buffer is decoded.
+            Dim intCount As Integer = utd8.GetChars(bb, 3, CInt(ms.Length) - 3, cc, 0)
+            strReturn = New [String](cc, 0, intCount)
 
             xtw.Close()
             ms.Close()
@@ -444,9 +446,9 @@ Partial Public Class clsKit
 
                     ' The value must read back exactly in the "yyyy/MM/dd HH:mm:ss" form, so a
                     ' value without leading zeros or seconds fails here even though IsDate
-                    ' accepted it. In a .NET format string, "/" and ":" take the current culture's
-                    ' separators.
-                    If CheckValue.ToString <> Convert.ToDateTime(CheckValue).ToString("yyyy/MM/dd HH:mm:ss") Then
+                    ' accepted it. The invariant culture keeps "/" and ":" as written, whatever the
+                    ' current culture's separators.
+                    If CheckValue.ToString <> Convert.ToDateTime(CheckValue).ToString("yyyy/MM/dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) Then
                         strMsg = ChgTranslateName_Msg("0000-410023", "[%INPUT DATA TYPE IS NOT IN CONSONANCE WITH YYYY/MM/DD HH:MM:SS,PLEASE CHECK INUPT CONTENT%]")
                         iMESExceptionManager.ExceptionManager.iMESMsgBoxShowDialog(strMsg, MsgBoxStyle.Exclamation)
 

@@ -34,7 +34,7 @@ Partial Public Class clsKit
                 End If
             End If
 
-            If dsTemp.Tables(0) Is Nothing OrElse dsTemp.Tables(0).Rows.Count = 0 Then
+            If dsTemp.Tables.Count = 0 OrElse dsTemp.Tables(0).Rows.Count = 0 Then
                 bUseHideColumn = False
             Else
                 bUseHideColumn = True

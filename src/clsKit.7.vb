@@ -32,6 +32,7 @@ Partial Public Class clsKit
             Dim newBackBrush As Brush = New SolidBrush(Color.White)
             Dim thisPage As TabPage = pTabControl.TabPages(e.Index)
             e.Graphics.FillRectangle(newBackBrush, rightArea)
+            newBackBrush.Dispose()
             Dim tabBounds As Rectangle = e.Bounds
             Dim cg As System.Drawing.Graphics = e.Graphics
             Dim myBackBrush As Brush
@@ -47,12 +48,15 @@ Partial Public Class clsKit
             If pTabControl.SelectedIndex = e.Index Then
                 myBackBrush = New SolidBrush(thisPage.BackColor)
                 cg.FillRectangle(myBackBrush, tabBounds)
+                myBackBrush.Dispose()
                 myBackBrush = New SolidBrush(thisPage.ForeColor)
                 cg.DrawString(strTitle, pTabControl.Font, myBackBrush, tabTextArea, sf)
             Else
                 myBackBrush = New SolidBrush(Color.Black)
                 cg.DrawString(strTitle, pTabControl.Font, myBackBrush, tabTextArea, sf)
             End If
+            myBackBrush.Dispose()
+            sf.Dispose()
         Catch ex As Exception
         End Try
 
@@ -208,6 +212,7 @@ Partial Public Class clsKit
                         End If
                     End If
                 End While
+                MyResourceManager.ReleaseAllResources()
                 MyResourceManager = Nothing
             End If
 
@@ -387,7 +392,7 @@ Partial Public Class clsKit
                     tmpObj.Timeout = TimeOut
                 End If
                 If LogOn Then
-                    Return tmpObj.invokeSrv_EnableLog(Method, New Object() {parameters}, LogOn)
+                    Return tmpObj.invokeSrv_EnableLog(Method, parameters, LogOn)
                 Else
                     Return tmpObj.invokeSrv(Method, parameters)
                 End If
@@ -606,7 +611,7 @@ Partial Public Class clsKit
             End Using
             ' A string reply means the server sent its XML status instead of bytes. A failed
             ' status becomes an MESException with the server's code and message.
-            If rtnObj.GetType Is GetType(String) Then
+            If TypeOf rtnObj Is String Then
                 Dim returnXml As New XmlDocument
                 returnXml.LoadXml(rtnObj.ToString)
                 If Not ChkExecutionSuccess(returnXml) Then
@@ -779,11 +784,12 @@ Partial Public Class clsKit
         Dim myClassName As String = ""
         Try
             myClassName = funGetClassName(WebServiceURL)
-            Dim Client As New WebClient
+            Dim description As ServiceDescription
             ' "?WSDL" is appended directly, so the URL must point at the service file itself and
             ' carry no query string.
-            Dim stream As Stream = Client.OpenRead(WebServiceURL + "?WSDL")
-            Dim description As ServiceDescription = ServiceDescription.Read(stream)
+            Using Client As New WebClient, stream As Stream = Client.OpenRead(WebServiceURL + "?WSDL")
+                description = ServiceDescription.Read(stream)
+            End Using
             'Initialize a service description importer.
             Dim Importer As New ServiceDescriptionImporter
             Importer.AddServiceDescription(description, "", "")

@@ -28,11 +28,10 @@ Partial Public Class clsKit
         Try
             objName = funGetClassName(url)
 
-            Dim objWClient As New Net.WebClient
-            Dim reader As System.IO.Stream = objWClient.OpenRead(url & "?WSDL")
-
             Dim objSchema As System.Web.Services.Description.ServiceDescription
-            objSchema = System.Web.Services.Description.ServiceDescription.Read(reader)
+            Using objWClient As New Net.WebClient, reader As System.IO.Stream = objWClient.OpenRead(url & "?WSDL")
+                objSchema = System.Web.Services.Description.ServiceDescription.Read(reader)
+            End Using
 
             Dim objImporter As New System.Web.Services.Description.ServiceDescriptionImporter
             objImporter.AddServiceDescription(objSchema, "", "")

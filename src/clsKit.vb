@@ -894,8 +894,9 @@ Partial Public Class clsKit
                                     Case "System.String"
                                         objDataColumnElement.InnerText = CInput(row(columnName).ToString)
                                     Case "System.DateTime"
-                                        objDataColumnElement.InnerText = _
-                                            Convert.ToDateTime(row(columnName).ToString).ToString("yyyy/MM/dd HH:mm:ss")
+                                        ' A null date is sent empty, as the other types send it.
+                                        objDataColumnElement.InnerText = If(IsDBNull(row(columnName)), "", _
+                                            Convert.ToDateTime(row(columnName).ToString).ToString("yyyy/MM/dd HH:mm:ss"))
                                     Case Else
                                         objDataColumnElement.InnerText = row(columnName).ToString
                                 End Select
@@ -1060,7 +1061,7 @@ Partial Public Class clsKit
             objSettings.IndentChars = "   "
             objSettings.NewLineChars = vbCrLf
             objSettings.NewLineHandling = NewLineHandling.Replace
-            objSettings.Encoding = System.Text.Encoding.UTF8
+            objSettings.Encoding = encoding
 
             Using objStream As New MemoryStream()
                 Dim objWriter As XmlWriter = XmlWriter.Create(objStream, objSettings)
@@ -1100,7 +1101,7 @@ Partial Public Class clsKit
             objSettings.IndentChars = "   "
             objSettings.NewLineChars = vbCrLf
             objSettings.NewLineHandling = NewLineHandling.Replace
-            objSettings.Encoding = System.Text.Encoding.UTF8
+            objSettings.Encoding = encoding
 
             Using objStream As New MemoryStream()
                 Dim objXmlDoc As New XmlDocument()
@@ -1225,7 +1226,7 @@ Partial Public Class clsKit
                                               ByRef strColumnName As String, _
                                               ByRef strFindValue As String) As Integer
 
-        Dim intFind As Integer
+        Dim intFind As Integer = -1
 
         Try
 
@@ -1238,7 +1239,7 @@ Partial Public Class clsKit
 
                 If strDataType = "System.DateTime" Then
 
-                    For intCount = 0 To dvData.Count
+                    For intCount = 0 To dvData.Count - 1
 
                         If dvData(intCount).Item(strColumnName) >= "#" & Format(CDate(strFindValue), "yyyy/MM/dd") & "#" Then
                             boolFind = True
@@ -1246,7 +1247,7 @@ Partial Public Class clsKit
                         End If
                     Next
                 Else
-                    For intCount = 0 To dvData.Count
+                    For intCount = 0 To dvData.Count - 1
 
                         If UCase(dvData(intCount).Item(strColumnName).ToString) = UCase(strFindValue) Then
                             boolFind = True

@@ -93,6 +93,11 @@ Public Class RequestXmlTests
         Assert.Equal("<request><parameter><lotno><value>A''1</value></lotno><qty><value>5</value></qty>" &
             "<steps><value><stepno>1</stepno><note>a</note></value><value><stepno>2</stepno><note>b</note></value></steps></parameter></request>",
             doc.OuterXml)
+        ' A null date goes empty.
+        Dim nulls As DataTable = Steps()
+        nulls.Rows(0)("Done") = DBNull.Value
+        clsKit.CombineXMLParameterMultiValue(doc, "Dates", "Table", "dates", nulls, "StepNo, Done", "StepNo = 1", "", True)
+        Assert.Equal("<dates><value><stepno>1</stepno><done></done></value></dates>", doc.SelectSingleNode("//dates").OuterXml)
     End Sub
 
     <Fact>

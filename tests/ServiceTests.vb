@@ -116,6 +116,16 @@ Public Class ServiceTests
             ' Another user's usable controls: none.
             clsKit.ExeGroupControlPriv(frm, "EXP0002", "GUEST")
             Assert.Equal("btnApply,btnConfirm", Locked(frm, Buttons))
+            clsKit.ExeGroupControlPriv(frm, "EXP0002")
+            ' The usable controls cannot be read (the user goes unescaped into the request): its
+            ' failure alone is shown, and the function's rules still apply.
+            Dim shown As String = Nothing
+            Dialogs.WithDialog(Function()
+                                   clsKit.ExeGroupControlPriv(frm, "EXP0002", "R&D")
+                                   Return True
+                               End Function, shown)
+            Assert.StartsWith("0000-899999 : An error occurred while parsing EntityName", shown)
+            Assert.Equal("btnApply,btnConfirm", Locked(frm, Buttons))
             ' The functions found by the forms' names, the query screen's first.
             Using query As New QueryScreen
                 clsKit.ExeGroupControlPriv(query, "Null")

@@ -83,6 +83,7 @@ Public Class SettingsTests
     <InlineData("Production", "MesWebServiceHost", "127.0.0.1:18080/MES")>
     <InlineData("Production", "SystemName", "MES example")>
     <InlineData("", "MesWebServiceHost", "")>
+    <InlineData("Plant1", "SystemName", "MES example")>
     Public Sub Job11_AppSettingsOfConfigFile(ByVal mode As String, ByVal key As String, ByVal value As String)
         clsGlobalVariables.gConfigFile = New Xml.XmlDocument
         clsGlobalVariables.gConfigFile.Load(Path.GetFullPath("MESSeries.exe.config"))

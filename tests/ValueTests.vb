@@ -32,6 +32,15 @@ Public Class ValueTests
         Assert.True(clsKit.IsBoolean("Yes", meaning))
         Assert.Equal("True", meaning)
         Assert.True(clsKit.CheckDataType(3, "2024/03/05 14:07:09"))
+        ' The same in a culture whose date separator is not "/".
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim shown As String = Nothing
+            Assert.True(WithDialog(Function() clsKit.CheckDataType(3, "2024/03/05 14:07:09"), shown))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.Equal("2024/03/05 14:07:09", clsKit.GetFormatTime(#3/5/2024 2:07:09 PM#))
         Dim now As Date = Date.ParseExact(clsKit.GetNow(), "yyyy/MM/dd HH:mm:ss", Nothing)
         Assert.InRange((Date.Now - now).TotalSeconds, 0, 2)

@@ -19,8 +19,6 @@ Public Class wsInvoke
 
     <WebMethod()>
     Public Function invokeSrv_EnableLog(ByVal Method As String, ByVal parameters() As Object, ByVal LogOn As Boolean) As Object
-        ' The client sends an Object() argument list as the only element of parameters.
-        If parameters IsNot Nothing AndAlso parameters.Length = 1 AndAlso TypeOf parameters(0) Is Object() Then parameters = CType(parameters(0), Object())
         If LogOn Then Log(Method, parameters, "", Nothing)
         Return Wrap(Dispatch(Method, parameters))
     End Function
