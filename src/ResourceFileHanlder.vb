@@ -122,8 +122,9 @@ Public Class ResourceFileHanlder
             If xloadfiles <> "" Then xloadfiles = Mid(xloadfiles, 2)
             If xloadfilesVersion <> "" Then xloadfilesVersion = Mid(xloadfilesVersion, 2)
 
-            Dim aFiles As String() = Split(xloadfiles, "|")
-            Dim aVersion As String() = Split(xloadfilesVersion, "|")
+            ' No file for the language gives no entries, and so an empty dictionary.
+            Dim aFiles As String() = If(xloadfiles = "", New String() {}, Split(xloadfiles, "|"))
+            Dim aVersion As String() = If(xloadfilesVersion = "", New String() {}, Split(xloadfilesVersion, "|"))
 
             'Order the files based on the value of the version number
             For x As Integer = 0 To aVersion.Length - 2
@@ -229,8 +230,9 @@ Public Class ResourceFileHanlder
             If xloadfiles <> "" Then xloadfiles = Mid(xloadfiles, 2)
             If xloadfilesVersion <> "" Then xloadfilesVersion = Mid(xloadfilesVersion, 2)
 
-            Dim aFiles As String() = Split(xloadfiles, "|")
-            Dim aVersion As String() = Split(xloadfilesVersion, "|")
+            ' No file for the language gives no entries, and so an empty dictionary.
+            Dim aFiles As String() = If(xloadfiles = "", New String() {}, Split(xloadfiles, "|"))
+            Dim aVersion As String() = If(xloadfilesVersion = "", New String() {}, Split(xloadfilesVersion, "|"))
 
             'Order the files based on the value of the version number
             For x As Integer = 0 To aVersion.Length - 2

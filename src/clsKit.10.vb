@@ -144,7 +144,8 @@ Partial Public Class clsKit
                 Dim keyState As Short = GetKeyState(vkey)
                 Dim lowWord As Integer = Low(keyState)
                 Dim highWord As Integer = High(keyState)
-                Dim toggled As Boolean = (lowWord = 1)
+                ' The low bit alone tells the toggle; the pressed bit is set in the same word.
+                Dim toggled As Boolean = ((lowWord And 1) = 1)
                 Dim pressed As Boolean = (highWord = 1)
                 Dim state As KeyStateInfo = New KeyStateInfo(key, pressed, toggled)
                 Return state

@@ -27,7 +27,8 @@ Partial Public Class clsKit
             ' Group-by rows are never matched, but their child rows are still searched.
             If objChildRow.IsGroupByRow = False Then
                 If objChildRow.Cells.Exists(strColumnName) = True Then
-                    If objChildRow.Cells(strColumnName).Value = strFindValue Then
+                    ' A null cell is no match.
+                    If Not objChildRow.Cells(strColumnName).Value Is DBNull.Value AndAlso objChildRow.Cells(strColumnName).Value = strFindValue Then
                         objChildRow_Return = objChildRow
                         Exit While
                     End If
@@ -184,7 +185,8 @@ ExitSearch:
                 If blnFind = True Then
 
                     For i = 0 To TmpPmyKey.Length - 1
-                        If Not (objChildRow.Cells(TmpPmyKey(i).ColumnName).Value = TmpVals(i)) Then
+                        ' A DBNull key cell never matches, as at the top level.
+                        If objChildRow.Cells(TmpPmyKey(i).ColumnName).Value Is DBNull.Value OrElse Not (objChildRow.Cells(TmpPmyKey(i).ColumnName).Value = TmpVals(i)) Then
                             blnFind = False
                             Exit For
                         End If
@@ -264,13 +266,13 @@ ExitSearch:
         Dim objResults As New Dictionary(Of String, String)
         Try
 
-            Dim Reader As New ResourceReader(ResourceFilePath)
-            Dim Enumerator As IDictionaryEnumerator = Reader.GetEnumerator
+            Using Reader As New ResourceReader(ResourceFilePath)
+                Dim Enumerator As IDictionaryEnumerator = Reader.GetEnumerator
 
-            Do While Enumerator.MoveNext
-                objResults.Add(CStr(Enumerator.Key), CStr(Enumerator.Value))
-            Loop
-            Reader.Close()
+                Do While Enumerator.MoveNext
+                    objResults.Add(CStr(Enumerator.Key), CStr(Enumerator.Value))
+                Loop
+            End Using
         Catch ex As Exception
             Throw
         End Try
@@ -506,6 +508,7 @@ ExitSearch:
                     IIf(rmResources.GetString(tmpGrid.DisplayLayout.Bands(bandIndex).Columns(colIndex).Key.ToUpper) = "", tmpGrid.DisplayLayout.Bands(bandIndex).Columns(colIndex).Header.Caption, rmResources.GetString(tmpGrid.DisplayLayout.Bands(bandIndex).Columns(colIndex).Key.ToUpper))
             Next colIndex
         Next bandIndex
+        rmResources.ReleaseAllResources()
     End Function
     Public Shared Function GetResourcePath() As String
 

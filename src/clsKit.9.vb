@@ -336,7 +336,7 @@ Partial Public Class clsKit
                                                 ' view holds only the columns just added for this
                                                 ' band, ordered by where they are shown.
                                                 dvTemp.RowFilter = "ControlOrder is Null"
-                                                If nIdx2 > 0 AndAlso dvTemp.Item(0)("ControlName") <> "EMPTY" Then '20240314 ADD nIdx2>0 條件是為了第0層底下的欄位在同一層，不要產生分隔行
+                                                If nIdx2 > 0 AndAlso dvTemp.Count > 0 AndAlso dvTemp.Item(0)("ControlName") <> "EMPTY" Then '20240314 ADD nIdx2>0 條件是為了第0層底下的欄位在同一層，不要產生分隔行
                                                     '新增分類的row
                                                     objGridRow = dt1.NewRow
                                                     ' The number in the divider name is the band index,
@@ -349,16 +349,17 @@ Partial Public Class clsKit
                                                     ' "ControlOrder is Null" filter, so the view shrinks
                                                     ' by one each turn and the loop ends. The divider
                                                     ' takes nColNo and the band's columns follow, e.g.
-                                                    ' divider 5, then 6, 7, 8.
+                                                    ' divider 5, then 6, 7, 8, and the next band starts at 9.
                                                     While dvTemp.Count > 0
                                                         dvTemp.Item(0)("ControlOrder") = nColNo + 1
                                                         nColNo = nColNo + 1
                                                     End While
+                                                    nColNo = nColNo + 1
                                                 Else
                                                     ' A band whose first column is keyed EMPTY has that
                                                     ' row renamed DIVIDING to act as the divider, rather
                                                     ' than getting an extra divider row.
-                                                    If nIdx2 > 0 AndAlso dvTemp.Item(0)("ControlName") = "EMPTY" Then '20241128 ADD 原先Grid
+                                                    If nIdx2 > 0 AndAlso dvTemp.Count > 0 AndAlso dvTemp.Item(0)("ControlName") = "EMPTY" Then '20241128 ADD 原先Grid
                                                         dvTemp.Item(0)("ControlName") = "DIVIDING"
                                                     End If
                                                     While dvTemp.Count > 0

@@ -218,9 +218,9 @@ Public Class frmBasisTemplat
         End If
 
         If cboSearchFieldValue.Visible Then
-            ' This relies on SelectedIndex having been set to 0 in cboSearchFieldName_ValueChanged
-            ' when the list was attached.
-            Result += clsKit.CombineXMLParameter("searchfieldvalue", "SearchFieldValue", "String", clsKit.CInput(cboSearchFieldValue.SelectedItem.DataValue.ToString), "")
+            ' SelectedIndex was set to 0 in cboSearchFieldName_ValueChanged when the list was
+            ' attached; an empty list, or no item selected, sends an empty value.
+            Result += clsKit.CombineXMLParameter("searchfieldvalue", "SearchFieldValue", "String", clsKit.CInput(If(cboSearchFieldValue.SelectedItem Is Nothing, "", cboSearchFieldValue.SelectedItem.DataValue.ToString)), "")
         End If
 
         Return Result
@@ -298,10 +298,10 @@ Public Class frmBasisTemplat
         temp.FiledName = FiledName
         temp.ValueList = ValueList
 
-        ' Registering here changes nothing on screen. The list only appears after the next
-        ' cboSearchFieldName.ValueChanged, so a list for the field already selected stays hidden
-        ' until the selection changes.
+        ' A list for the field already selected is shown at once; any other appears when its
+        ' field is chosen.
         CollectionOfValueList.Add(temp)
+        If cboSearchFieldName.SelectedIndex >= 0 Then cboSearchFieldName_ValueChanged(cboSearchFieldName, EventArgs.Empty)
 
     End Sub
 

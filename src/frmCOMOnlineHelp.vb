@@ -215,11 +215,13 @@ Public Class frmCOMOnlineHelp
                         FS.Write(byteFile, 0, byteFile.Length)
                         FS.Close()
 
-                        ' The zip is deleted only when extraction reports failure.
+                        ' The zip is deleted when extraction reports failure, and the description is
+                        ' loaded only from a successful one, never from an earlier window's file.
                         If Not clsKit.ZipPachage.UnCompressFile(strAppResources, FinalPath, True) Then
                             System.IO.File.Delete(FinalPath)
+                        Else
+                            rtxDynamic.LoadFile(strAppResources & "\AttachFile.Rtf", RichTextBoxStreamType.RichText)
                         End If
-                        rtxDynamic.LoadFile(strAppResources & "\AttachFile.Rtf", RichTextBoxStreamType.RichText)
                     End If
 
                     rtxDynamic.Top = intSumTop

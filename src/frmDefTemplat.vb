@@ -27,7 +27,8 @@ Public Class frmDefTemplat
         End Get
         Set(ByVal Value As Boolean)
             Me.btnApply.Visible = Value
-            If Me.btnApply.Visible = True Then
+            ' The value set decides, since a hidden form reports every button as not visible.
+            If Value = True Then
                 Me.btnConfirm.Location = New System.Drawing.Point(IntBtnConfirmX, Me.btnConfirm.Location.Y)
                 Me.btnClose.Location = New System.Drawing.Point(IntBtnCloseX, Me.btnClose.Location.Y)
             Else

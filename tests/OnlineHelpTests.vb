@@ -145,13 +145,14 @@ Public Class OnlineHelpTests
         Assert.Equal({"iugParts: PART_NO;STATUS"}, Shown(PressF1()))
     End Sub
 
-    ''' <summary>A child band is listed only when some row has child rows, after a DIVIDING row, or
-    ''' after its own first column when that is keyed EMPTY.</summary>
+    ''' <summary>A child band is listed only when some row has child rows and some of its columns are
+    ''' for online help, after a DIVIDING row, or after its own first column when that is keyed EMPTY.</summary>
     <Theory>
     <InlineData("LOT_NO", True, "iugParts: PART_NO;STATUS;DIVIDING1;LOT_NO;PART_NO")>
     <InlineData("EMPTY", True, "iugParts: PART_NO;STATUS;DIVIDING;PART_NO")>
     <InlineData("LOT_NO", False, "iugParts: PART_NO;STATUS")>
-    Public Sub Job20_AChildBandFollowsADividingRow(ByVal firstLotColumn As String, ByVal withLot As Boolean, ByVal expected As String)
+    <InlineData("LOT_NO", True, "iugParts: PART_NO;STATUS", False)>
+    Public Sub Job20_AChildBandFollowsADividingRow(ByVal firstLotColumn As String, ByVal withLot As Boolean, ByVal expected As String, Optional ByVal lotHelp As Boolean = True)
         Dim grid As UltraGrid = AddParts(screen, 0).iMESUltraGrid
         Dim data As New DataSet
         data.Tables.Add(CType(grid.DataSource, DataTable))
@@ -161,6 +162,9 @@ Public Class OnlineHelpTests
         data.Relations.Add("PartLot", data.Tables("Part").Columns("PART_NO"), lots.Columns("PART_NO"))
         If withLot Then lots.Rows.Add("L-1", "P-100")
         grid.DataSource = data
+        For Each column As UltraGridColumn In grid.DisplayLayout.Bands(1).Columns
+            If Not lotHelp Then column.Tag = New clsGridColumnTag With {.UseOnlineHelp = False}
+        Next
 
         Assert.Equal({expected}, Shown(PressF1()))
     End Sub

@@ -27,10 +27,13 @@ Public Class RecordTests
         Assert.Equal(1, clsKit.FindRecordPosition(ds.Tables("Lot").DefaultView, "LotNo", "l2"))
         ' The position is in the view sorted by the key columns.
         Assert.Equal(1, clsKit.FindRecordPosition_ByMutiCol(stp.DefaultView, {stp.Columns("LotNo"), stp.Columns("StepNo")}, New Object() {"L1", 2}))
+        ' L1's first step has no quantity: a null cell is passed over, not an error.
+        stp.Rows(1)("Qty") = DBNull.Value
         Dim g As iMESUltraGrid.iMESUltraGridControl = Grid(ds)
         Assert.Equal(1, clsKit.FindRecordPosition(g, "Grade", "B").Index)
         Assert.Equal(3, clsKit.FindRecordPosition(g, "StepNo", "2").Cells("Qty").Value)
         Assert.Equal(2, clsKit.FindRecordPosition_ByMutiCol(g, {stp.Columns("Qty")}, New Object() {3}).Cells("StepNo").Value)
+        Assert.Equal(2, clsKit.FindRecordPosition(g, "Qty", "3").Cells("StepNo").Value)
     End Sub
 
     <Fact>

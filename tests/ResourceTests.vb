@@ -62,6 +62,9 @@ Public Class ResourceTests
         Assert.Equal("Query 12", loaded("QUERY"))
         Assert.Equal("查詢", clsKit.GetResValueOnce("QUERY", once))
         Assert.Equal("ONE", clsKit.GetResValueOnce("ONE", once))
+        ' A language with no file in the folder gives empty dictionaries.
+        Assert.Empty(clsKit.GetGlobalResourceDictionary_Once("fr"))
+        Assert.Empty(ResourceFileHanlder.GetGlobalResourceDictionary("fr"))
         clsGlobalVariables.gAppPath = Nothing
         Assert.Equal(Application.StartupPath, clsKit.GetResourcePath())
     End Sub

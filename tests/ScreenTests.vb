@@ -219,6 +219,9 @@ Public Class ScreenTests
             Assert.False(Find(Of UltraTextEditor)(frm, "txtSearchFieldValue").Visible)
             Assert.True(Find(Of UltraComboEditor)(frm, "cboSearchFieldValue").Visible)
             Assert.Equal(Param("SearchFieldName", "WO.STATUS") & Param("SearchFieldValue", "A"), frm.Condition("", "WO"))
+            ' With no value chosen, the value goes empty.
+            Find(Of UltraComboEditor)(frm, "cboSearchFieldValue").SelectedIndex = -1
+            Assert.Equal(Param("SearchFieldName", "STATUS") & Param("SearchFieldValue", ""), frm.Condition(""))
             ' Back on a field without a list, the text box returns.
             cboName.SelectedIndex = 0
             Assert.True(Find(Of UltraTextEditor)(frm, "txtSearchFieldValue").Visible)
@@ -256,6 +259,13 @@ Public Class ScreenTests
             Assert.Equal("720|814", Find(Of UltraButton)(frm, "btnConfirm").Left & "|" & Find(Of UltraButton)(frm, "btnClose").Left)
             Find(Of UltraButton)(frm, "btnClose").PerformClick()
             Assert.True(frm.IsDisposed)
+            ' Apply shown while the form is hidden leaves the buttons in place.
+            Using hidden As New DefScreen
+                hidden.Show()
+                hidden.Hide()
+                hidden.ApplyVisible = True
+                Assert.Equal("720|814", Find(Of UltraButton)(hidden, "btnConfirm").Left & "|" & Find(Of UltraButton)(hidden, "btnClose").Left)
+            End Using
         Finally
             frm.Dispose()
         End Try
