@@ -564,6 +564,7 @@ ExitSearch:
             ' A text editor holds data, not a caption: its name shares the key of its label.
             If TypeOf objItem Is TextBoxBase OrElse TypeOf objItem Is Infragistics.Win.UltraWinEditors.UltraTextEditor Then Continue For
             Dim strName As String = If(TypeOf objItem Is DataGridColumnStyle, objItem.MappingName, objItem.Name)
+            If String.IsNullOrEmpty(strName) Then Continue For
             Dim nPrefixLength As Integer = 0
             Do While nPrefixLength < strName.Length AndAlso Not Char.IsUpper(strName(nPrefixLength))
                 nPrefixLength += 1

@@ -390,6 +390,8 @@ Partial Public Class clsKit
                                             ' The value table is added whether or not its grid is
                                             ' visible.
                                             dsControlInfo.Tables.Add(dt2)
+                                            ' The next grid's values get a table of their own.
+                                            dt2 = Nothing
                                         End If
                                     ElseIf TypeOf (colCtrls(nIdx1)) Is DataGrid Then
                                         ' A DataView source is read through its first table style.

@@ -783,7 +783,8 @@ Partial Public Class clsKit
                             objSingleParameterItemElement.InnerText = item.Value.DataType
                         Case "value"
                             If item.Value.DataType = "String" Then
-                                objSingleParameterItemElement.InnerText = _
+                                ' CInput escapes already, so its text is set as XML, not escaped again.
+                                objSingleParameterItemElement.InnerXml = _
                                     CInput(item.Value.ParaValue.Trim())
                             Else
                                 objSingleParameterItemElement.InnerText = _
@@ -892,7 +893,7 @@ Partial Public Class clsKit
 
                                 Select Case dtSource.Columns(columnName).DataType.ToString
                                     Case "System.String"
-                                        objDataColumnElement.InnerText = CInput(row(columnName).ToString)
+                                        objDataColumnElement.InnerXml = CInput(row(columnName).ToString)
                                     Case "System.DateTime"
                                         ' A null date is sent empty, as the other types send it.
                                         objDataColumnElement.InnerText = If(IsDBNull(row(columnName)), "", _
@@ -989,7 +990,7 @@ Partial Public Class clsKit
             '속성값
             objCommonElement = pXmlDoc.CreateElement("value")
             If type = "String" Then
-                objCommonElement.InnerText = CInput(value)
+                objCommonElement.InnerXml = CInput(value)
             Else
                 objCommonElement.InnerText = value
             End If

@@ -123,6 +123,18 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
+    Public Sub Job20_TwoGridsEachGetTheirOwnValues()
+        AddParts(screen, 0).Tag = "PART_NO"
+        Dim more As iMESUltraGridControl = AddParts(screen, 1)
+        more.Name = "iugMore"
+        more.Top = 230
+        more.Tag = "STATUS"
+
+        ' iugMore has no row in the server's table map: its values alone are listed.
+        Assert.Equal({"iugParts_V: P-100;P-200", "iugParts: PART_NO;STATUS", "iugMore_V: A;H"}, Shown(PressF1()))
+    End Sub
+
+    <Fact>
     Public Sub Job20_AControlTaggedNotForOnlineHelpIsLeftOut()
         AddLabel(screen, "lblLIKE1", 0).Tag = New clsControlTag With {.UseOnlineHelp = False}
         AddLabel(screen, "lblSTATUS", 1)

@@ -63,18 +63,18 @@ Public Class RequestXmlTests
         Dim doc As XmlDocument = Nothing
         Assert.True(clsKit.InitRequestXmlDoc(doc, "1.0", "utf-8"))
         clsKit.CombineXMLIdentity(doc, "T1", "SYS", "F1", "PC1", "U1", "2024/3/5 14:07:09", "en")
-        Dim para As New Dictionary(Of String, clsKit._SingleParameter) From {{"LotNo", New clsKit._SingleParameter("String", " A'1 ", "lot")}}
+        Dim para As New Dictionary(Of String, clsKit._SingleParameter) From {{"LotNo", New clsKit._SingleParameter("String", " A'1&2 ", "lot")}}
         clsKit.CombineXMLParameter(doc, para)
         clsKit.CombineXMLParameterMultiValue(doc, "Steps", "Table", "steps", Steps(), "*", "StepNo > 1", "StepNo DESC")
         clsKit.CombineXMLAdditional(doc, "extra")
         clsKit.CombineAddXML_Add(doc, "Qty", "Integer", "5")
-        clsKit.CombineAddXML_Edit(doc, "Note", "String", "ok")
+        clsKit.CombineAddXML_Edit(doc, "Note", "String", "R&D")
         Assert.Equal("<?xml version=""1.0"" encoding=""utf-8""?><request><identity><transactionid>T1</transactionid><moduleid>SYS</moduleid>" &
             "<functionid>F1</functionid><computername>PC1</computername><curuserno>U1</curuserno><sendtime>2024/03/05 14:07:09</sendtime>" &
-            "<languagemode>en</languagemode></identity><parameter><lotno><name>LotNo</name><type>String</type><value>A''1</value><desc>lot</desc></lotno>" &
+            "<languagemode>en</languagemode></identity><parameter><lotno><name>LotNo</name><type>String</type><value>A''1&amp;2</value><desc>lot</desc></lotno>" &
             "<steps><name>Steps</name><type>Table</type><value><stepno>3</stepno><note>c</note><done>2024/03/07 20:00:00</done></value>" &
             "<value><stepno>2</stepno><note>b</note><done>2024/03/06 08:00:00</done></value><desc>steps</desc></steps><additional>extra</additional>" &
-            "<field><name>Qty</name><type>Integer</type><value>5</value></field><field><name>Note</name><type>String</type><value>ok</value></field>" &
+            "<field><name>Qty</name><type>Integer</type><value>5</value></field><field><name>Note</name><type>String</type><value>R&amp;D</value></field>" &
             "</parameter></request>", doc.OuterXml)
         Dim pretty As String = clsKit.GetPrettyXml(doc, Text.Encoding.UTF8)
         Assert.StartsWith("<request>" & vbCrLf & "   <identity>" & vbCrLf & "      <transactionid>T1</transactionid>" & vbCrLf, pretty)
@@ -93,11 +93,12 @@ Public Class RequestXmlTests
         Assert.Equal("<request><parameter><lotno><value>A''1</value></lotno><qty><value>5</value></qty>" &
             "<steps><value><stepno>1</stepno><note>a</note></value><value><stepno>2</stepno><note>b</note></value></steps></parameter></request>",
             doc.OuterXml)
-        ' A null date goes empty.
+        ' A null date goes empty; text is escaped once.
         Dim nulls As DataTable = Steps()
         nulls.Rows(0)("Done") = DBNull.Value
-        clsKit.CombineXMLParameterMultiValue(doc, "Dates", "Table", "dates", nulls, "StepNo, Done", "StepNo = 1", "", True)
-        Assert.Equal("<dates><value><stepno>1</stepno><done></done></value></dates>", doc.SelectSingleNode("//dates").OuterXml)
+        nulls.Rows(0)("Note") = "x&y"
+        clsKit.CombineXMLParameterMultiValue(doc, "Dates", "Table", "dates", nulls, "Note, Done", "StepNo = 1", "", True)
+        Assert.Equal("<dates><value><note>x&amp;y</note><done></done></value></dates>", doc.SelectSingleNode("//dates").OuterXml)
     End Sub
 
     <Fact>

@@ -98,6 +98,7 @@ Public Class ScreenTests
         Dim mnuScreens As New iMESMenuItem("mnuScreens", "x"), mnuQuery As New iMESMenuItem("mnuPartQuery", "x")
         mnuQuery.MenuItems.Add(New iMESMenuItem("mnuParts", "x"))
         mnuScreens.MenuItems.Add(mnuQuery)
+        mnuScreens.MenuItems.Add(New iMESMenuItem With {.Text = "-"}) ' an unnamed separator keeps its text
         mdi.Menu = New MainMenu(New MenuItem() {mnuScreens})
         Dim pnl As New Panel, grid As New DataGrid With {.Name = "dgParts"}
         Dim style As New DataGridTableStyle
