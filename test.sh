@@ -13,4 +13,12 @@ cd tests/bin/Debug/net48
 # The runner runs from beside the tests: its folder is Application.StartupPath, where the library
 # reads MESSeries.exe.config.
 cp "$runner"/xunit.console.exe* "$runner"/xunit.runner.*.dll .
-xvfb-run -a mono xunit.console.exe COMKit.Tests.dll -noshadow "$@"
+# The tests run in the runner's own AppDomain (-noappdomain), so their config is the runner's:
+# unloading a test AppDomain can hang Mono when it aborts the timer thread.
+cp COMKit.Tests.dll.config xunit.console.exe.config
+rm -f results.xml
+rc=0
+xvfb-run -a timeout -k 10 600 mono xunit.console.exe COMKit.Tests.dll -noshadow -noappdomain -xml results.xml "$@" || rc=$?
+# Should Mono still hang on its way out after the run, the results the runner wrote decide.
+if [ "$rc" -ge 124 ] && grep -q '<assembly .* failed="0" .* errors="0"' results.xml 2>/dev/null; then rc=0; fi
+exit "$rc"

@@ -7,7 +7,7 @@ Public Class SettingsTests
     Implements IDisposable
 
     ' MESSeries.exe.config lies beside the runner (Application.StartupPath) and in the current folder;
-    ' the AppDomain's own config is COMKit.Tests.dll.config (tests/App.config).
+    ' the AppDomain's own config is COMKit.Tests.dll.config (tests/App.config), run as the runner's.
     Private ReadOnly mSaved As Object() = {clsGlobalVariables.gMESWebServiceHost, clsGlobalVariables.gCUSWebServiceHost, clsGlobalVariables.gSFCWebServiceHost,
         clsGlobalVariables.gERPWebServiceHost, clsGlobalVariables.gEnableSSL, clsGlobalVariables.gConfigFile, clsGlobalVariables.gSettingMode, clsGlobalVariables.gAppPath}
 
