@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Net
 Imports System.Xml
 
-''' <summary>Job 16: calling a service found by its WSDL (a proxy compiled by VBCodeProvider, so vbnc must be on PATH).</summary>
+''' <summary>Calling a service found by its WSDL (a proxy compiled by VBCodeProvider, so vbnc must be on PATH).</summary>
 Public Class DynamicCallTests
 
     Private Const Host As String = "http://127.0.0.1:18080/MES/"
@@ -22,7 +22,7 @@ Public Class DynamicCallTests
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
-    Public Sub Job16_InvokeSrvDirect(ByVal performanceLog As Boolean)
+    Public Sub InvokeSrvDirect(ByVal performanceLog As Boolean)
         Dim url As String = Host & "wsInvoke.asmx"
         ' SYS is an active module: the request reaches the service.
         Dim doc As XmlDocument = Reply(clsKit.invokeSrv_Direct(url, "wsSYS.LoadSysActiveModule", ActiveModuleRequest("SYS"), performanceLog))
@@ -35,7 +35,7 @@ Public Class DynamicCallTests
     End Sub
 
     <Fact>
-    Public Sub Job16_InvokeWSDynamic()
+    Public Sub InvokeWSDynamic()
         Dim url As String = Host & "wsSYS.asmx"
         Dim doc As XmlDocument = Reply(clsKit.invokeWS_Dynamic(url, "LoadSysActiveModule", ActiveModuleRequest("SYS")))
         Assert.True(clsKit.ChkExecutionSuccess(doc))
@@ -50,7 +50,7 @@ Public Class DynamicCallTests
     End Sub
 
     <Fact>
-    Public Sub Job16_WsdlAndCompileFailuresReachCaller()
+    Public Sub WsdlAndCompileFailuresReachCaller()
         ' No such service: the WSDL download fails.
         Assert.Throws(Of WebException)(Function() clsKit.invokeSrv_Direct(Host & "wsNone.asmx", "wsSYS.GetAPServerTime", ""))
         ' A WSDL whose two operations differ only in case gives a proxy that Visual Basic rejects.

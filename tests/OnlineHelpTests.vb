@@ -2,7 +2,7 @@ Imports COM_Kit.TagInformation
 Imports Infragistics.Win.UltraWinGrid
 Imports iMESUltraGrid
 
-''' <summary>Job 20: F1 on a screen, through the keyboard stand-in (stubs/user32) and the hook that
+''' <summary>F1 on a screen, through the keyboard stand-in (stubs/user32) and the hook that
 ''' clsOnlineHelp.AddEventToForm installs, opens frmCOMOnlineHelp with the stand-in server's table
 ''' map, form and table descriptions of the screen frmExampleQuery.</summary>
 Public Class OnlineHelpTests
@@ -107,7 +107,7 @@ Public Class OnlineHelpTests
     End Function
 
     <Fact>
-    Public Sub Job20_F1ShowsTheScreensDescriptionAndFieldsWithTheFocusedOneHighlighted()
+    Public Sub F1ShowsTheScreensDescriptionAndFieldsWithTheFocusedOneHighlighted()
         AddLabel(screen, "lblLIKE1", 0)
         Dim grid As iMESUltraGridControl = AddParts(screen, 1)
         grid.Tag = "PART_NO" ' the grid's values get a table of their own
@@ -123,7 +123,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub Job20_TwoGridsEachGetTheirOwnValues()
+    Public Sub TwoGridsEachGetTheirOwnValues()
         AddParts(screen, 0).Tag = "PART_NO"
         Dim more As iMESUltraGridControl = AddParts(screen, 1)
         more.Name = "iugMore"
@@ -135,7 +135,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub Job20_AControlTaggedNotForOnlineHelpIsLeftOut()
+    Public Sub AControlTaggedNotForOnlineHelpIsLeftOut()
         AddLabel(screen, "lblLIKE1", 0).Tag = New clsControlTag With {.UseOnlineHelp = False}
         AddLabel(screen, "lblSTATUS", 1)
         AddParts(screen, 2).Tag = New clsControlTag With {.UseOnlineHelp = False}
@@ -144,7 +144,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub Job20_AGridColumnsTagOverridesItsHiddenState()
+    Public Sub AGridColumnsTagOverridesItsHiddenState()
         Dim grid As UltraGrid = AddParts(screen, 0).iMESUltraGrid
         CType(grid.DataSource, DataTable).Columns.Add("CREATOR")
         CType(grid.DataSource, DataTable).Columns.Add("REVISER")
@@ -164,7 +164,7 @@ Public Class OnlineHelpTests
     <InlineData("EMPTY", True, "iugParts: PART_NO;STATUS;DIVIDING;PART_NO")>
     <InlineData("LOT_NO", False, "iugParts: PART_NO;STATUS")>
     <InlineData("LOT_NO", True, "iugParts: PART_NO;STATUS", False)>
-    Public Sub Job20_AChildBandFollowsADividingRow(ByVal firstLotColumn As String, ByVal withLot As Boolean, ByVal expected As String, Optional ByVal lotHelp As Boolean = True)
+    Public Sub AChildBandFollowsADividingRow(ByVal firstLotColumn As String, ByVal withLot As Boolean, ByVal expected As String, Optional ByVal lotHelp As Boolean = True)
         Dim grid As UltraGrid = AddParts(screen, 0).iMESUltraGrid
         Dim data As New DataSet
         data.Tables.Add(CType(grid.DataSource, DataTable))
@@ -182,7 +182,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub Job20_FieldsAreListedInTabOrderLevelByLevel()
+    Public Sub FieldsAreListedInTabOrderLevelByLevel()
         AddLabel(screen, "lblREVISEDATE", 2)
         AddLabel(screen, "lblCREATEDATE", 1)
         Dim page As TabPage = AddTabPage(0)
@@ -194,7 +194,7 @@ Public Class OnlineHelpTests
     End Sub
 
     <Fact>
-    Public Sub Job20_ASecondF1ClosesTheEarlierHelpWindow()
+    Public Sub ASecondF1ClosesTheEarlierHelpWindow()
         AddLabel(screen, "lblSTATUS", 0)
         Dim first As Form = PressF1()
 

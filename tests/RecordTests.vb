@@ -1,4 +1,4 @@
-''' <summary>Jobs 4 and 5: finding a record in a DataView or a hierarchical grid, DataView filters, marking rows.</summary>
+''' <summary>Finding a record in a DataView or a hierarchical grid, DataView filters, marking rows.</summary>
 Public Class RecordTests
 
     ' Lot (LotNo, Grade, Qty) with child rows Step (LotNo, StepNo, Qty); L2's step comes first in its table.
@@ -21,7 +21,7 @@ Public Class RecordTests
     End Function
 
     <Fact>
-    Public Sub Job4_FindRecord()
+    Public Sub FindRecord()
         Dim ds As DataSet = Lots()
         Dim stp As DataTable = ds.Tables("Step")
         Assert.Equal(1, clsKit.FindRecordPosition(ds.Tables("Lot").DefaultView, "LotNo", "l2"))
@@ -37,7 +37,7 @@ Public Class RecordTests
     End Sub
 
     <Fact>
-    Public Sub Job4_MissingKeyColumn()
+    Public Sub MissingKeyColumn()
         Dim ds As DataSet = Lots()
         Dim g As iMESUltraGrid.iMESUltraGridControl = Grid(ds)
         ' A top row without the key column ends the search with Nothing, though L1's step 2 exists below.
@@ -49,7 +49,7 @@ Public Class RecordTests
     End Sub
 
     <Fact>
-    Public Sub Job4_FindByDate()
+    Public Sub FindByDate()
         Dim t As New DataTable
         t.Columns.Add("Done", GetType(Date))
         t.Rows.Add(#3/4/2024#) : t.Rows.Add(#3/6/2024#) : t.Rows.Add(#3/8/2024#)
@@ -59,7 +59,7 @@ Public Class RecordTests
     End Sub
 
     <Fact>
-    Public Sub Job5_FilterAndMark()
+    Public Sub FilterAndMark()
         Dim t As New DataTable
         t.Columns.Add("LotNo", GetType(String)) : t.Columns.Add("Qty", GetType(Integer)) : t.Columns.Add("Done", GetType(Date))
         t.Rows.Add("O'Neil", 5, #3/5/2024 10:00:00 AM#) : t.Rows.Add("O'Neil", 5, #3/7/2024#)
@@ -79,7 +79,7 @@ Public Class RecordTests
     End Sub
 
     <Fact>
-    Public Sub Job5_DateFilterTakesWholeDays()
+    Public Sub DateFilterTakesWholeDays()
         Dim t As New DataTable
         t.Columns.Add("Done", GetType(Date))
         For Each d As Date In {#3/4/2024 11:59:59 PM#, #3/5/2024#, #3/6/2024 11:59:59 PM#, #3/7/2024#}

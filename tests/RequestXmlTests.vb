@@ -1,6 +1,6 @@
 Imports System.Xml
 
-''' <summary>Jobs 1 to 3: request XML as text and as an XmlDocument, and reading a reply.</summary>
+''' <summary>Request XML as text and as an XmlDocument, and reading a reply.</summary>
 Public Class RequestXmlTests
 
     Private Shared Function Steps() As DataTable
@@ -15,7 +15,7 @@ Public Class RequestXmlTests
     End Function
 
     <Fact>
-    Public Sub Job1_TextRequest()
+    Public Sub TextRequest()
         clsGlobalVariables.gLanguageMode = "en"
         Dim para As String = clsKit.CombineXMLParameter("lot", "LotNo", "String", clsKit.CInput(" A&B "), "lot") &
             clsKit.CombineXMLParameter("Qty", "Integer", "5", "") &
@@ -40,7 +40,7 @@ Public Class RequestXmlTests
     End Sub
 
     <Fact>
-    Public Sub Job1_LabelRequest()
+    Public Sub LabelRequest()
         Const head As String = "<?xml version=""1.0"" encoding=""utf-8""?><LABEL><PRINT_VAR><LABEL_TYPE>FG</LABEL_TYPE><LABEL_PATH/>"
         Dim var As String = clsKit.CombineXMLParameter_Label("LotNo", "A1") & clsKit.CombineXMLParameter_Label("Spec")
         Assert.Equal(head & "<PRINTER_NAME/><PRINTER_PORT/><PRINT_CNT>2</PRINT_CNT></PRINT_VAR> <VAR><LOTNO>A1</LOTNO><SPEC>  </SPEC></VAR></LABEL>",
@@ -50,7 +50,7 @@ Public Class RequestXmlTests
     End Sub
 
     <Fact>
-    Public Sub Job1_Escaping()
+    Public Sub Escaping()
         Assert.Equal("O''Neil &lt;A&amp;B&gt;", clsKit.CInput("O'Neil <A&B>"))
         Assert.Equal("O'Neil &lt;A&amp;B&gt;", clsKit.CInputWithOutSingleQuotes("O'Neil <A&B>"))
         ' CUnInput undoes the escaping exactly once, and turns a double quote into a single one.
@@ -59,7 +59,7 @@ Public Class RequestXmlTests
     End Sub
 
     <Fact>
-    Public Sub Job2_DocumentRequest()
+    Public Sub DocumentRequest()
         Dim doc As XmlDocument = Nothing
         Assert.True(clsKit.InitRequestXmlDoc(doc, "1.0", "utf-8"))
         clsKit.CombineXMLIdentity(doc, "T1", "SYS", "F1", "PC1", "U1", "2024/3/5 14:07:09", "en")
@@ -83,7 +83,7 @@ Public Class RequestXmlTests
     End Sub
 
     <Fact>
-    Public Sub Job2_MinContentForm()
+    Public Sub MinContentForm()
         Dim doc As XmlDocument = Nothing
         clsKit.InitRequestXmlDoc(doc)
         Dim para As New Dictionary(Of String, clsKit._SingleParameter) From {
@@ -102,7 +102,7 @@ Public Class RequestXmlTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ReadReply()
+    Public Sub ReadReply()
         Dim reply As New XmlDocument
         reply.LoadXml("<response><result>success</result><value/></response>")
         Assert.True(clsKit.ChkExecutionSuccess(reply))

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Resources
 Imports Infragistics.Win.UltraWinGrid
 
-''' <summary>Jobs 7 and 8: resource dictionaries and translating texts.</summary>
+''' <summary>Resource dictionaries and translating texts.</summary>
 Public Class ResourceTests
     Implements IDisposable
 
@@ -47,7 +47,7 @@ Public Class ResourceTests
     End Sub
 
     <Fact>
-    Public Sub Job7_VersionedGlobalDictionary()
+    Public Sub VersionedGlobalDictionary()
         ' No language means "en"; the dictionary loads on first use.
         clsGlobalVariables.gLanguageMode = Nothing
         Assert.Equal(Folder, clsKit.GetResourcePath())
@@ -70,7 +70,7 @@ Public Class ResourceTests
     End Sub
 
     <Fact>
-    Public Sub Job7_ReadSortMerge()
+    Public Sub ReadSortMerge()
         Dim file As String = Path.Combine(Folder, "traditional.resources")
         WriteResources(file, "B", "資料", "A", "x")
         Assert.Equal("资料", ResourceFileHanlder.ReadResourceFile(file, True)("B"))
@@ -84,7 +84,7 @@ Public Class ResourceTests
     End Sub
 
     <Fact>
-    Public Sub Job8_TranslateNames()
+    Public Sub TranslateNames()
         Assert.Equal("Query 12", clsKit.ChgTranslateName("query"))
         Dim names As New Dictionary(Of String, String) From {{"query", "a"}, {"nosuch", "b"}}
         Assert.True(clsKit.ChgTranslateName(names, "en", False))
@@ -113,7 +113,7 @@ Public Class ResourceTests
     <InlineData("A[%X[%LOT%]Z%]", "A[%XLotZ%]")>
     <InlineData("[%LOT%] then [%HOLD", "Lot then [%HOLD")>
     <InlineData("No markers", "No markers")>
-    Public Sub Job8_TranslateMessages(ByVal message As String, ByVal content As String)
+    Public Sub TranslateMessages(ByVal message As String, ByVal content As String)
         Assert.Equal("0000-100001 : Lot not found" & vbCrLf & content, clsKit.ChgTranslateName_Msg("0000-100001", message))
         Assert.Equal("0000-100002" & vbCrLf & content, clsKit.ChgTranslateName_Msg("0000-100002", message))
         Assert.Equal(content, clsKit.ChgTranslateName_Content(message))
@@ -122,7 +122,7 @@ Public Class ResourceTests
     End Sub
 
     <Fact>
-    Public Sub Job8_MissingResourceFile()
+    Public Sub MissingResourceFile()
         Dim empty As String = Path.Combine(Folder, "empty")
         Directory.CreateDirectory(empty)
         clsGlobalVariables.gAppPath = empty

@@ -4,7 +4,7 @@ Imports Infragistics.Win.Misc
 Imports Infragistics.Win.UltraWinEditors
 Imports iMESMainMenu
 
-''' <summary>Jobs 9, 10, 21 and 22: screens translated and styled, the style helpers, and the query
+''' <summary>Screens translated and styled, the style helpers, and the query
 ''' and definition template screens.</summary>
 Public Class ScreenTests
     Implements IDisposable
@@ -93,7 +93,7 @@ Public Class ScreenTests
     End Class
 
     <Fact>
-    Public Sub Job9_TranslateScreens()
+    Public Sub TranslateScreens()
         Dim mdi As New Form With {.Name = "frmParts", .IsMdiContainer = True}
         Dim mnuScreens As New iMESMenuItem("mnuScreens", "x"), mnuQuery As New iMESMenuItem("mnuPartQuery", "x")
         mnuQuery.MenuItems.Add(New iMESMenuItem("mnuParts", "x"))
@@ -119,7 +119,7 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub Job9_StyleScreen()
+    Public Sub StyleScreen()
         clsGlobalVariables.gEnableStyle = True
         clsGlobalVariables.gSYSFunctionTable = Nothing
         clsGlobalVariables.gMESWebServiceHost = "127.0.0.1:18080/MES"
@@ -155,7 +155,7 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub Job9_TitleByExecutionFile()
+    Public Sub TitleByExecutionFile()
         clsGlobalVariables.gEnableStyle = True
         Dim tbl As New DataTable
         tbl.Columns.Add("FunctionNo") : tbl.Columns.Add("FunctionKey") : tbl.Columns.Add("ExecutionFile")
@@ -173,7 +173,7 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub Job10_StyleHelpers()
+    Public Sub StyleHelpers()
         Dim tab As New TabControl With {.DrawMode = TabDrawMode.OwnerDrawFixed, .Size = New Size(300, 100)}
         tab.TabPages.Add(New TabPage("One") With {.BackColor = Color.Red})
         tab.TabPages.Add(New TabPage("Two") With {.BackColor = Color.Red})
@@ -207,7 +207,7 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub Job21_QueryScreen()
+    Public Sub QueryTemplateScreen()
         Using frm As New QueryScreen
             frm.Show()
             Dim cboName As UltraComboEditor = Find(Of UltraComboEditor)(frm, "cboSearchFieldName")
@@ -230,7 +230,7 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub Job21_EmptyConditionAndIssueState()
+    Public Sub EmptyConditionAndIssueState()
         Using frm As New QueryScreen
             frm.Show()
             ' An empty typed value, or no search field at all, gives no condition.
@@ -247,7 +247,7 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub Job22_DefinitionScreen()
+    Public Sub DefinitionScreen()
         Dim frm As New DefScreen
         Try
             frm.Show()

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Xml
 Imports Infragistics.Win.UltraWinEditors
 
-''' <summary>Jobs 13, 14 and 15: screen rights, server time and active modules, and every way of
+''' <summary>Screen rights, server time and active modules, and every way of
 ''' calling the MES service, through clsKit against the running stand-in server (user ADMIN).</summary>
 Public Class ServiceTests
     Implements IDisposable
@@ -72,7 +72,7 @@ Public Class ServiceTests
     End Function
 
     <Fact>
-    Public Sub Job13_ExeIssueControl()
+    Public Sub ExeIssueControl()
         Using frm As New QueryScreen, def As New DefScreen
             clsKit.ExeIssueControl(0, frm)
             Assert.Equal("", Locked(frm, QueryControls))
@@ -88,7 +88,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub Job13_FailureReplyReachesDialogAndLocksScreen()
+    Public Sub FailureReplyReachesDialogAndLocksScreen()
         ' The identity goes into the request unescaped: the server cannot read it and answers with a failure.
         clsGlobalVariables.gUserNo = "R&D"
         Using frm As New QueryScreen
@@ -100,7 +100,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub Job13_ExeGroupControlPriv()
+    Public Sub ExeGroupControlPriv()
         Assert.True(clsKit.funChkUserFunctionControlPriv("EXP0002"))
         Assert.False(clsKit.funChkUserFunctionControlPriv("EXP0003"))
         Using frm As New DefScreen
@@ -136,7 +136,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub Job14_ServerTimeAndActiveModule()
+    Public Sub ServerTimeAndActiveModule()
         Assert.InRange(clsKit.funGetAPServerTime(), Now.AddMinutes(-1), Now.AddMinutes(1))
         Assert.InRange(clsKit.funGetDBServerTime(), Now.AddMinutes(-1), Now.AddMinutes(1))
         Assert.True(clsKit.funIdetiryActiveModule("SYS"))
@@ -144,7 +144,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub Job15_XmlStringVariants()
+    Public Sub XmlStringVariants()
         ' A user of its own, to find this test's lines in the server's log.
         Dim user As String = "U" & Now.Ticks
         clsGlobalVariables.gUserNo = user
@@ -156,7 +156,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub Job15_TableAndDataSetVariants()
+    Public Sub TableAndDataSetVariants()
         Dim dt As DataTable = Nothing
         Node(clsKit.InvokeSrv("wsUSR.LoadUserPriv", Request("UserNo", "ADMIN"), dt), "loaduserpriv")
         Assert.Equal({"EXP0001", "EXP0002"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r("FunctionNo").ToString()))
@@ -174,7 +174,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub Job15_AsyncVariants()
+    Public Sub AsyncVariants()
         Dim ar As IAsyncResult = clsKit.BeginInvokeSrv("wsSYS.LoadSysActiveModule", Request("ActiveModule", "SYS"))
         Assert.Equal("1", Node(clsKit.EndInvokeSrv(ar), "ACTIVEMODULE"))
         Dim ds As DataSet = Nothing
@@ -193,7 +193,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub Job15_TypedVariants()
+    Public Sub TypedVariants()
         ' A Byte() buffer goes with the XML (the server stores it as a form's help file) and comes back from invokeSrvByte.
         clsGlobalVariables.gLanguageMode = "zh-CHS"
         Dim req As String = Request("FormName", "FRMEXAMPLEDEF")
@@ -213,7 +213,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub Job15_ModuleAndSession()
+    Public Sub ModuleAndSession()
         Dim user As String = "U" & Now.Ticks
         clsGlobalVariables.gUserNo = user
         Assert.Equal("1", Node(clsKit.invokeSrv_Session("wsSYS.LoadSysActiveModule", Request("ActiveModule", "SYS")), "ACTIVEMODULE"))

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Net.NetworkInformation
 Imports System.Reflection
 
-''' <summary>Jobs 11, 12, 17, 18 and 19: settings, service addresses, IP addresses, versions, add-ons, zip packages.</summary>
+''' <summary>Settings, service addresses, IP addresses, versions, add-ons, zip packages.</summary>
 Public Class SettingsTests
     Implements IDisposable
 
@@ -23,7 +23,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job11_LocalizeWebServices()
+    Public Sub LocalizeWebServices()
         clsGlobalVariables.gMESWebServiceHost = Nothing
         clsGlobalVariables.gCUSWebServiceHost = "cus.test:81"
         clsGlobalVariables.gSFCWebServiceHost = "sfc.test"
@@ -57,7 +57,7 @@ Public Class SettingsTests
     <InlineData("Test", "", "Plant", "P1")>
     <InlineData("Test", "", "Nosuch", "")>
     <InlineData("Production", "", "MesWebServiceHost", Nothing)>
-    Public Sub Job11_AppSettings(ByVal mode As String, ByVal section As String, ByVal key As String, ByVal value As String)
+    Public Sub AppSettings(ByVal mode As String, ByVal section As String, ByVal key As String, ByVal value As String)
         ' Under Mono a SOAP call swaps in System.Web's config system, which reads the program's
         ' config otherwise: the program's own settings are read in a new domain, as at start.
         Dim domain As AppDomain = AppDomain.CreateDomain("settings", Nothing, AppDomain.CurrentDomain.SetupInformation)
@@ -84,7 +84,7 @@ Public Class SettingsTests
     <InlineData("Production", "SystemName", "MES example")>
     <InlineData("", "MesWebServiceHost", "")>
     <InlineData("Plant1", "SystemName", "MES example")>
-    Public Sub Job11_AppSettingsOfConfigFile(ByVal mode As String, ByVal key As String, ByVal value As String)
+    Public Sub AppSettingsOfConfigFile(ByVal mode As String, ByVal key As String, ByVal value As String)
         clsGlobalVariables.gConfigFile = New Xml.XmlDocument
         clsGlobalVariables.gConfigFile.Load(Path.GetFullPath("MESSeries.exe.config"))
         clsGlobalVariables.gSettingMode = mode
@@ -92,7 +92,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job11_MainMenuFileName()
+    Public Sub MainMenuFileName()
         clsGlobalVariables.gAppPath = "/menus"
         Assert.Equal("/menus\MainMenu.xml", clsKit.GetMainMenuFileName())
         clsGlobalVariables.gAppPath = Nothing
@@ -100,7 +100,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job12_IPAddresses()
+    Public Sub IPAddresses()
         Dim own As String() = NetworkInterface.GetAllNetworkInterfaces().SelectMany(Function(n) n.GetIPProperties().UnicastAddresses).
             Where(Function(a) a.Address.AddressFamily = Net.Sockets.AddressFamily.InterNetwork AndAlso Not Net.IPAddress.IsLoopback(a.Address)).
             Select(Function(a) a.Address.ToString()).ToArray()
@@ -111,7 +111,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job17_Versions()
+    Public Sub Versions()
         Assert.Equal("COM_KIT", clsKit.GetModuleName())
         Dim caller As Assembly = GetType(SettingsTests).Assembly
         Assert.Equal(caller.GetCustomAttribute(Of AssemblyFileVersionAttribute)().Version, clsKit.GetClientVersion(caller))
@@ -126,7 +126,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job18_LoadAssembly()
+    Public Sub LoadAssembly()
         Assert.Equal("iMES", clsKit.LoadAssembly("iMES.dll").GetName().Name)
         Dim shown As String = Nothing
         Assert.True(WithDialog(Function() clsKit.LoadAssembly("NoAddOn.dll") Is Nothing, shown))
@@ -134,7 +134,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job19_ZipPackages()
+    Public Sub ZipPackages()
         Dim root As String = Path.Combine(Path.GetTempPath(), "comkit-zip-" & Guid.NewGuid().ToString("N"))
         Dim src As String = Path.Combine(root, "src"), out As String = Path.Combine(root, "out"), pkg As String = Path.Combine(root, "p.zip")
         Directory.CreateDirectory(Path.Combine(src, "sub"))

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Resources
 
-''' <summary>Job 6: converting and checking values.</summary>
+''' <summary>Converting and checking values.</summary>
 Public Class ValueTests
 
     ' CheckDataType's messages come from msg_name.en.resources (code texts) and
@@ -24,7 +24,7 @@ Public Class ValueTests
     End Function
 
     <Fact>
-    Public Sub Job6_ConvertValues()
+    Public Sub ConvertValues()
         Assert.Equal("1Z", clsKit.Tran10_36(71))
         Assert.Equal("10", clsKit.Tran10_34(34))
         Assert.Equal("FF", clsKit.Tran10_16(255))
@@ -47,7 +47,7 @@ Public Class ValueTests
     End Sub
 
     <Fact>
-    Public Sub Job6_Tran10_34SkipsIAndO()
+    Public Sub Tran10_34SkipsIAndO()
         Dim seen As New HashSet(Of String)
         For n As Long = 0 To 34 * 34 - 1
             Dim s As String = clsKit.Tran10_34(n)
@@ -64,7 +64,7 @@ Public Class ValueTests
     <InlineData(" No ", True, "False")>
     <InlineData("maybe", False, "Null")>
     <InlineData("", False, "Null")>
-    Public Sub Job6_IsBooleanWords(ByVal word As String, ByVal isWord As Boolean, ByVal meaning As String)
+    Public Sub IsBooleanWords(ByVal word As String, ByVal isWord As Boolean, ByVal meaning As String)
         Dim value As String = "Null"
         Assert.Equal(isWord, clsKit.IsBoolean(word, value))
         Assert.Equal(meaning, value)
@@ -77,7 +77,7 @@ Public Class ValueTests
     <InlineData(2, "x%", "0000-200014" & vbCrLf & "Must be Percent Value")>
     <InlineData(3, "2024/3/5", "0000-410023 : Bad date form" & vbCrLf & "INPUT DATA TYPE IS NOT IN CONSONANCE WITH YYYY/MM/DD HH:MM:SS,PLEASE CHECK INUPT CONTENT")>
     <InlineData(4, "maybe", "0000-200013 : Not a boolean" & vbCrLf & "Enter Y or N")>
-    Public Sub Job6_CheckDataTypeMessages(ByVal dataType As Integer, ByVal value As String, ByVal message As String)
+    Public Sub CheckDataTypeMessages(ByVal dataType As Integer, ByVal value As String, ByVal message As String)
         clsGlobalVariables.gAppPath = ResourceFolder
         clsGlobalVariables.gLanguageMode = "en"
         clsGlobalVariables.gLoadResurceFileFlag = False
