@@ -118,7 +118,7 @@ Partial Public Class clsKit
                                     Optional ByVal pInvokeType As _enuInvokeType = _enuInvokeType._Load,
                                     Optional ByVal LogKeyFields() As String = Nothing,
                                     Optional ByVal Customize As Boolean = False,
-                                    Optional ByVal TimeOut As Int32 = -999,
+                                    Optional ByVal TimeOut As Int32 = defInteger,
                                     Optional ByVal LogOn As Boolean = False) As String
         Try
             '----Parameter control----
@@ -129,9 +129,9 @@ Partial Public Class clsKit
                 ' Lets the proxy accept gzip or deflate compressed responses.
                 ws.EnableDecompression = True
 
-                ' -999 means keep the proxy's default timeout. Any other value, in milliseconds,
+                ' defInteger means keep the proxy's default timeout. Any other value, in milliseconds,
                 ' replaces it.
-                If TimeOut <> -999 Then ws.Timeout = TimeOut
+                If TimeOut <> defInteger Then ws.Timeout = TimeOut
 
                 Return ws.invokeSrv_Module(Method, New Object() {InXml}, pInvokeType, LogKeyFields, LogOn)
 
@@ -152,7 +152,7 @@ Partial Public Class clsKit
                                     Optional ByVal pInvokeType As _enuInvokeType = _enuInvokeType._Load,
                                     Optional ByVal LogKeyFields() As String = Nothing,
                                     Optional ByVal Customize As Boolean = False,
-                                    Optional ByVal TimeOut As Int32 = -999,
+                                    Optional ByVal TimeOut As Int32 = defInteger,
                                     Optional ByVal LogOn As Boolean = False) As String
         Try
             '----Parameter control----
@@ -162,7 +162,7 @@ Partial Public Class clsKit
 
                 ws.EnableDecompression = True
 
-                If TimeOut <> -999 Then ws.Timeout = TimeOut
+                If TimeOut <> defInteger Then ws.Timeout = TimeOut
 
                 Return ws.invokeSrv_Module_DataSet(Method, New Object() {InXml}, pInvokeType, LogKeyFields, LogOn, pDataSet)
 
@@ -204,7 +204,7 @@ Partial Public Class clsKit
             ' result.
             Return Nothing
         Catch ex As Exception
-            Call iMESShowDialog("0000-899999", "Load Assembly Fail!" & vbCrLf & ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Call iMESShowDialog(defWinErrCode, "Load Assembly Fail!" & vbCrLf & ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return Nothing
         End Try
 

@@ -241,7 +241,7 @@ Partial Public Class clsKit
     ''' <param name="TimeOut">超時時限(選項，單位毫秒)</param>
     ''' <returns>返回值</returns>
     ''' <remarks></remarks>
-    Public Shared Function InvokeSrv(ByVal Method As String, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As String
+    Public Shared Function InvokeSrv(ByVal Method As String, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As String
         Try
             ' Each call builds a new proxy and resolves its URL again, so a changed language or
             ' Customize flag takes effect on the next call.
@@ -251,7 +251,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
 
@@ -275,7 +275,7 @@ Partial Public Class clsKit
     ''' <param name="LogOn">是否記錄Log(選項，默認不記錄)</param>
     ''' <returns>返回值</returns>
     ''' <remarks></remarks>
-    Public Shared Function InvokeSrv(ByVal Method As String, ByVal InXml As String, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999, Optional ByVal LogOn As Boolean = False) As String
+    Public Shared Function InvokeSrv(ByVal Method As String, ByVal InXml As String, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger, Optional ByVal LogOn As Boolean = False) As String
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -283,7 +283,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
 
@@ -300,7 +300,7 @@ Partial Public Class clsKit
         End Try
     End Function
 
-    Public Shared Function InvokeSrv(ByVal Method As String, ByVal InXml As String, ByRef pDataTable As DataTable, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As String
+    Public Shared Function InvokeSrv(ByVal Method As String, ByVal InXml As String, ByRef pDataTable As DataTable, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As String
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -308,7 +308,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 ' The proxy fills pDataTable through ByRef; the string return value is separate
@@ -320,7 +320,7 @@ Partial Public Class clsKit
         End Try
     End Function
 
-    Public Shared Function InvokeSrv(ByVal Method As String, ByVal InXml As String, ByRef pDataSet As DataSet, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As String
+    Public Shared Function InvokeSrv(ByVal Method As String, ByVal InXml As String, ByRef pDataSet As DataSet, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As String
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -328,7 +328,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 ' The proxy fills pDataSet through ByRef; the string return value is separate from
@@ -351,7 +351,7 @@ Partial Public Class clsKit
     ''' <param name="LogOn">是否記錄Log(選項，默認不記錄)</param>
     ''' <returns>返回值</returns>
     ''' <remarks></remarks>
-    Public Shared Function InvokeSrv(ByVal Method As String, ByVal InXml As String, buffer As Byte(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999, Optional ByVal LogOn As Boolean = False) As String
+    Public Shared Function InvokeSrv(ByVal Method As String, ByVal InXml As String, buffer As Byte(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger, Optional ByVal LogOn As Boolean = False) As String
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -359,7 +359,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
 
@@ -380,7 +380,7 @@ Partial Public Class clsKit
         End Try
     End Function
 
-    Public Shared Function InvokeSrv(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999, Optional ByVal LogOn As Boolean = False) As String
+    Public Shared Function InvokeSrv(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger, Optional ByVal LogOn As Boolean = False) As String
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -388,7 +388,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 If LogOn Then
@@ -412,7 +412,7 @@ Partial Public Class clsKit
     ''' <param name="TimeOut">超時時限(選項，單位毫秒)</param>
     ''' <returns>返回值</returns>
     ''' <remarks></remarks>
-    Public Shared Function InvokeSrv_DataTableParameter(ByVal Method As String, ByVal parameters As Object(), ByRef dtResultDataTable As DataTable, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As String
+    Public Shared Function InvokeSrv_DataTableParameter(ByVal Method As String, ByVal parameters As Object(), ByRef dtResultDataTable As DataTable, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As String
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -420,7 +420,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 ' dtResultDataTable is ByRef and receives the table produced by the call.
@@ -444,7 +444,7 @@ Partial Public Class clsKit
     ''' <param name="LogOn">是否紀錄 Log</param>
     ''' <returns>Inavaible</returns>
     ''' <remarks></remarks>
-    Public Shared Function BeginInvokeSrv(ByVal Method As String, ByVal InXml As String, Optional ByVal Customize As Boolean = False, Optional ByVal callback As AsyncCallback = Nothing, Optional ByVal asyncState As Object = Nothing, Optional ByVal TimeOut As Integer = -999, Optional ByVal LogOn As Boolean = False) As IAsyncResult
+    Public Shared Function BeginInvokeSrv(ByVal Method As String, ByVal InXml As String, Optional ByVal Customize As Boolean = False, Optional ByVal callback As AsyncCallback = Nothing, Optional ByVal asyncState As Object = Nothing, Optional ByVal TimeOut As Integer = defInteger, Optional ByVal LogOn As Boolean = False) As IAsyncResult
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -452,7 +452,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
 
@@ -480,7 +480,7 @@ Partial Public Class clsKit
     ''' <param name="TimeOut">超時設定</param>
     ''' <returns>Inavaible</returns>
     ''' <remarks></remarks>
-    Public Shared Function BeginInvokeSrv(ByVal Method As String, ByVal InXml As String, ByRef pDataSet As DataSet, Optional ByVal Customize As Boolean = False, Optional ByVal callback As AsyncCallback = Nothing, Optional ByVal asyncState As Object = Nothing, Optional ByVal TimeOut As Integer = -999) As IAsyncResult
+    Public Shared Function BeginInvokeSrv(ByVal Method As String, ByVal InXml As String, ByRef pDataSet As DataSet, Optional ByVal Customize As Boolean = False, Optional ByVal callback As AsyncCallback = Nothing, Optional ByVal asyncState As Object = Nothing, Optional ByVal TimeOut As Integer = defInteger) As IAsyncResult
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -488,7 +488,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
 
@@ -560,7 +560,7 @@ Partial Public Class clsKit
     ''' <param name="handler">處理返回結果事件句柄</param>
     ''' <param name="TimeOut">超時時限(選項，單位毫秒)</param>
     ''' <remarks>返回值為異步事件，方法參數InXml</remarks>
-    Public Shared Sub invokeSrv_Async(ByVal Method As String, ByVal InXml As String, Optional ByVal Customize As Boolean = False, Optional ByVal handler As wsInvoke.invokeSrvCompletedEventHandler = Nothing, Optional ByVal TimeOut As Integer = -999)
+    Public Shared Sub invokeSrv_Async(ByVal Method As String, ByVal InXml As String, Optional ByVal Customize As Boolean = False, Optional ByVal handler As wsInvoke.invokeSrvCompletedEventHandler = Nothing, Optional ByVal TimeOut As Integer = defInteger)
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -568,7 +568,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 '添加事件處理
@@ -595,7 +595,7 @@ Partial Public Class clsKit
     ''' <param name="TimeOut">超時時間</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function invokeSrvByte(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As Byte()
+    Public Shared Function invokeSrvByte(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As Byte()
         Try
             Dim rtnObj As Object
             Using tmpObj As New wsInvoke.wsInvoke
@@ -604,7 +604,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 rtnObj = tmpObj.invokeSrv(Method, parameters)
@@ -637,7 +637,7 @@ Partial Public Class clsKit
     ''' <param name="TimeOut">超時時間</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function invokeSrvDataSet(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As DataSet
+    Public Shared Function invokeSrvDataSet(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As DataSet
         Dim rtnObj As Object = Nothing
         Try
             '此類別 using dispose 的功能是及時釋放不能複用的資源 IP port ...
@@ -648,7 +648,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 rtnObj = tmpObj.invokeSrv(Method, parameters)
@@ -674,7 +674,7 @@ Partial Public Class clsKit
     ''' <param name="TimeOut">超時時間</param>
     ''' <returns>返回時間 DateTime.MinValue表示返回為Null</returns>
     ''' <remarks></remarks>
-    Public Shared Function invokeSrvDateTime(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As DateTime
+    Public Shared Function invokeSrvDateTime(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As DateTime
         Dim rtnObj As Object = Nothing
         Try
             Using tmpObj As New wsInvoke.wsInvoke
@@ -683,7 +683,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 rtnObj = tmpObj.invokeSrv(Method, parameters)
@@ -710,7 +710,7 @@ Partial Public Class clsKit
     ''' <param name="TimeOut">超時時間</param>
     ''' <returns>返回値:服務器返回的XML資料</returns>
     ''' <remarks></remarks>
-    Public Shared Function invokeSrvBoolean(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As Boolean
+    Public Shared Function invokeSrvBoolean(ByVal Method As String, ByVal parameters As Object(), Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As Boolean
         Dim rtnObj As Object = Nothing
         Try
             Using tmpObj As New wsInvoke.wsInvoke
@@ -719,7 +719,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 rtnObj = tmpObj.invokeSrv(Method, parameters)
@@ -741,7 +741,7 @@ Partial Public Class clsKit
 
     '根據MO在WebService保存登入信息(session)
     '2017/3/1由於此方法定義參數與InvokeSrv相同,react碼修改爲使用此方法呼叫,因此改爲Public
-    Public Shared Function invokeSrv_Session(ByVal Method As String, ByVal InXml As String, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = -999) As String
+    Public Shared Function invokeSrv_Session(ByVal Method As String, ByVal InXml As String, Optional ByVal Customize As Boolean = False, Optional ByVal TimeOut As Integer = defInteger) As String
         Try
             Using tmpObj As New wsInvoke.wsInvoke
                 '修改成多國語言
@@ -749,7 +749,7 @@ Partial Public Class clsKit
                 '壓縮後傳送(選項:一定要)
                 tmpObj.EnableDecompression = True
                 '設置超時時間(選項)
-                If TimeOut <> -999 Then
+                If TimeOut <> defInteger Then
                     tmpObj.Timeout = TimeOut
                 End If
                 ' Sends InXml as the only argument, like the single-XML InvokeSrv overload, so

@@ -576,7 +576,7 @@ Partial Public Class clsKit
                     Catch ex As Exception
                         ' The flag is already True, so the key is still swallowed after this
                         ' dialog.
-                        iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+                        iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
                     End Try
                 End If
             End If

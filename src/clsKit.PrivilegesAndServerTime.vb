@@ -65,7 +65,7 @@ Partial Public Class clsKit
         Catch ex As iMESException.MESException
             iMESExceptionManager.ExceptionManager.iMESShowDialog(ex.ErrorCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
         Catch ex As Exception
-            iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+            iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
         Finally
             ' The DataSet is disposed here even when the loop throws.
             dsTemp.Dispose()
@@ -92,7 +92,7 @@ Partial Public Class clsKit
         sOutRequest = CombineXMLRequest(sOutIdentity, tmpXMLHeader)
 
         Try
-            sOutResult = InvokeSrv("wsUSR.ChkUserFunctionControlPriv", sOutRequest, False, -999, False)
+            sOutResult = InvokeSrv("wsUSR.ChkUserFunctionControlPriv", sOutRequest, False, defInteger, False)
             xmlDoc.LoadXml(sOutResult)
 
             If ChkExecutionSuccess(xmlDoc) Then 'ExecutionCode = 0000
@@ -113,7 +113,7 @@ Partial Public Class clsKit
         Catch ex As iMESException.MESException
             iMESExceptionManager.ExceptionManager.iMESShowDialog(ex.ErrorCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
         Catch ex As Exception
-            iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+            iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
         Finally
             If xmlDoc IsNot Nothing Then xmlDoc = Nothing
         End Try
@@ -151,7 +151,7 @@ Partial Public Class clsKit
         sOutRequest = CombineXMLRequest(sOutIdentity, tmpXMLHeader)
 
         Try
-            Dim sOutResult As String = InvokeSrv("wsUSR.LoadUserFormUsableControl", sOutRequest, False, -999, False)
+            Dim sOutResult As String = InvokeSrv("wsUSR.LoadUserFormUsableControl", sOutRequest, False, defInteger, False)
             xmlDoc.LoadXml(sOutResult)
 
             If ChkExecutionSuccess(xmlDoc) Then 'ExecutionCode = 0000
@@ -182,7 +182,7 @@ Partial Public Class clsKit
         Catch ex As iMESException.MESException
             iMESExceptionManager.ExceptionManager.iMESShowDialog(ex.ErrorCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
         Catch ex As Exception
-            iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+            iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
         Finally
             If xmlDoc IsNot Nothing Then xmlDoc = Nothing
         End Try
@@ -208,7 +208,7 @@ Partial Public Class clsKit
         Dim xmlDoc As System.Xml.XmlDocument = Nothing
 
         Try
-            sOut = InvokeSrv("wsSYS.LoadSYSFunctionControl", sOutRequest, False, -999, False)
+            sOut = InvokeSrv("wsSYS.LoadSYSFunctionControl", sOutRequest, False, defInteger, False)
             xmlDoc = New System.Xml.XmlDocument
             xmlDoc.LoadXml(sOut)
 
@@ -242,7 +242,7 @@ Partial Public Class clsKit
         Catch ex As iMESException.MESException
             iMESExceptionManager.ExceptionManager.iMESShowDialog(ex.ErrorCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
         Catch ex As Exception
-            iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+            iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
         Finally
             If dsTemp IsNot Nothing Then
                 dsTemp.Dispose()
@@ -276,7 +276,7 @@ Partial Public Class clsKit
             sOutRequest = CombineXMLRequest(sOutIdentity, tmpXMLHeader)
             Dim xmlDoc As New System.Xml.XmlDocument
             Try
-                sOutResult = InvokeSrv("wsSYS.LoadSystemFunction", sOutRequest, False, -999, False)
+                sOutResult = InvokeSrv("wsSYS.LoadSystemFunction", sOutRequest, False, defInteger, False)
                 xmlDoc.LoadXml(sOutResult)
 
                 If ChkExecutionSuccess(xmlDoc) Then
@@ -310,7 +310,7 @@ Partial Public Class clsKit
                     iMESExceptionManager.ExceptionManager.iMESShowDialog(GetExceptionCode(xmlDoc), GetExceptionSysMsg(xmlDoc), GetExceptionStack(xmlDoc), MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
                 End If
             Catch ex As Exception
-                iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+                iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
             Finally
                 xmlDoc = Nothing
             End Try
@@ -324,14 +324,14 @@ Partial Public Class clsKit
     Public Shared Function funGetAPServerTime() As Date
         Dim sOutResult As String
 
-        Dim dtTemp As Date = #12/31/1900#
+        Dim dtTemp As Date = defDateTime
 
         Dim xmlDoc As New System.Xml.XmlDocument
 
         Try
             Dim sOutIdentity As String = CombineXMLIdentity(clsGlobalVariables.gComputerName, clsGlobalVariables.gUserNo, clsKit.GetNow)
             Dim tmpXMLHeader As String = ""
-            sOutResult = InvokeSrv("wsSYS.GetAPServerTime", CombineXMLRequest(sOutIdentity, tmpXMLHeader), False, -999, False)
+            sOutResult = InvokeSrv("wsSYS.GetAPServerTime", CombineXMLRequest(sOutIdentity, tmpXMLHeader), False, defInteger, False)
 
             xmlDoc.LoadXml(sOutResult)
 
@@ -357,7 +357,7 @@ Partial Public Class clsKit
             iMESExceptionManager.ExceptionManager.iMESShowDialog(ex.ErrorCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
             Exit Function
         Catch ex As Exception
-            iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+            iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
             Exit Function
         Finally
 
@@ -369,14 +369,14 @@ Partial Public Class clsKit
     Public Shared Function funGetDBServerTime() As Date
         Dim sOutResult As String
 
-        Dim dtTemp As Date = #12/31/1900#
+        Dim dtTemp As Date = defDateTime
 
         Dim xmlDoc As New System.Xml.XmlDocument
 
         Try
             Dim sOutIdentity As String = CombineXMLIdentity(clsGlobalVariables.gComputerName, clsGlobalVariables.gUserNo, clsKit.GetNow)
             Dim tmpXMLHeader As String = ""
-            sOutResult = InvokeSrv("wsSYS.GetDBServerTime", CombineXMLRequest(sOutIdentity, tmpXMLHeader), False, -999, False)
+            sOutResult = InvokeSrv("wsSYS.GetDBServerTime", CombineXMLRequest(sOutIdentity, tmpXMLHeader), False, defInteger, False)
 
             xmlDoc.LoadXml(sOutResult)
 
@@ -400,7 +400,7 @@ Partial Public Class clsKit
             iMESExceptionManager.ExceptionManager.iMESShowDialog(ex.ErrorCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
             Exit Function
         Catch ex As Exception
-            iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+            iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
             Exit Function
         Finally
 

@@ -430,7 +430,7 @@ Partial Public Class clsKit
         ' The result stays -1 on every early exit, and only reaching the end sets it to 0.
         Try
             Dim objXmlDocument As New Xml.XmlDocument
-            strResponseXML = InvokeSrv("wsSYS.LoadIssueControlForm", strRequestXML, False, -999, False)
+            strResponseXML = InvokeSrv("wsSYS.LoadIssueControlForm", strRequestXML, False, defInteger, False)
             objXmlDocument.LoadXml(strResponseXML)
 
             If (ChkExecutionSuccess(objXmlDocument) = True) Then
@@ -458,7 +458,7 @@ Partial Public Class clsKit
             objXmlDocument = Nothing
 
         Catch ex As Exception  'No fatal system error nouse system error message, using application message instead 
-            iMESExceptionManager.ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
+            iMESExceptionManager.ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, iMESExceptionManager.ExceptionManager.UserErrorDefaultButton.Button1, "")
             Exit Function
         End Try
         '將回傳值設定為0

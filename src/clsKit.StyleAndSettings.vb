@@ -340,7 +340,7 @@ Partial Public Class clsKit
 
             'Invoke subGroupXmlResult Web Service 
             Dim subGroupWebServiceResult As String
-            subGroupWebServiceResult = InvokeSrv("wsUSR.LoadUserPriv", subGroupXmlRequest, False, -999, False)
+            subGroupWebServiceResult = InvokeSrv("wsUSR.LoadUserPriv", subGroupXmlRequest, False, defInteger, False)
 
             'Analyze the Web Service Result
             xmlDoc.LoadXml(subGroupWebServiceResult)

@@ -238,9 +238,9 @@ Public Class frmBasisTemplat
         If rdoActive.Checked = True Then Return Issue.Active
         If rdoPending.Checked = True Then Return Issue.Pending
         If rdoUnused.Checked = True Then Return Issue.Unused
-        ' -999 means no radio button is checked. It matches no Issue member, so the IssueState
+        ' defInteger means no radio button is checked. It matches no Issue member, so the IssueState
         ' property then holds an undefined value.
-        Return -999
+        Return defInteger
     End Function
 
     ''' <summary>

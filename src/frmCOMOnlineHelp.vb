@@ -83,7 +83,7 @@ Public Class frmCOMOnlineHelp
         strParameter &= clsKit.CombineXMLParameter("formname", "FormName", "String", strModuleFormName(1).ToUpper, "")
         InXml = clsKit.CombineXMLRequest(strIdentity, strParameter)
         Try
-            OutXml = clsKit.InvokeSrv("wsSYS.LoadSystemTableMap", InXml, False, -999, False)
+            OutXml = clsKit.InvokeSrv("wsSYS.LoadSystemTableMap", InXml, False, defInteger, False)
             XmlDoc.LoadXml(OutXml)
             If clsKit.ChkExecutionSuccess(XmlDoc) Then
                 strTableMap = XmlDoc.GetElementsByTagName("returnvalue").Item(0).SelectNodes("systemtablemap").Item(0).SelectNodes("name").Item(0).InnerXml
@@ -108,7 +108,7 @@ Public Class frmCOMOnlineHelp
         Catch ex As MESException
             ExceptionManager.iMESShowDialog(CStr(ex.ErrorCode), ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
         Catch ex As Exception
-            ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
+            ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
         End Try
         LoadTableMap = 0
     End Function
@@ -129,7 +129,7 @@ Public Class frmCOMOnlineHelp
         strParameter &= clsKit.CombineXMLParameter("formname", "FormName", "String", strModuleFormName(1).ToUpper, "")
         InXml = clsKit.CombineXMLRequest(strIdentity, strParameter)
         Try
-            OutXml = clsKit.InvokeSrv("wsSYS.LoadSystemFormDesc", InXml, False, -999, False)
+            OutXml = clsKit.InvokeSrv("wsSYS.LoadSystemFormDesc", InXml, False, defInteger, False)
             XmlDoc.LoadXml(OutXml)
             If clsKit.ChkExecutionSuccess(XmlDoc) Then
                 strFormdesc = XmlDoc.GetElementsByTagName("returnvalue").Item(0).SelectNodes("systemformdesc").Item(0).SelectNodes("name").Item(0).InnerXml
@@ -268,7 +268,7 @@ Public Class frmCOMOnlineHelp
         Catch ex As MESException
             ExceptionManager.iMESShowDialog(CStr(ex.ErrorCode), ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
         Catch ex As Exception
-            ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
+            ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
         End Try
         LoadFormDesc = 0
     End Function
@@ -333,7 +333,7 @@ Public Class frmCOMOnlineHelp
         strParameter &= clsKit.CombineXMLParameterMultiValue("columnname", "ColumnName", "String", strColumn, "")
         InXml = clsKit.CombineXMLRequest(strIdentity, strParameter)
         Try
-            OutXml = clsKit.InvokeSrv("wsSYS.LoadTableDesc", InXml, False, -999, False)
+            OutXml = clsKit.InvokeSrv("wsSYS.LoadTableDesc", InXml, False, defInteger, False)
             XmlDoc.LoadXml(OutXml)
             If clsKit.ChkExecutionSuccess(XmlDoc) Then
                 Dim strLoadTableDesc As String = XmlDoc.GetElementsByTagName("returnvalue").Item(0).SelectNodes("loadtabledesc").Item(0).SelectNodes("name").Item(0).InnerXml
@@ -406,7 +406,7 @@ Public Class frmCOMOnlineHelp
         Catch ex As MESException
             ExceptionManager.iMESShowDialog(CStr(ex.ErrorCode), ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
         Catch ex As Exception
-            ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
+            ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
         End Try
         LoadTableDesc = 0
     End Function
@@ -493,7 +493,7 @@ Public Class frmCOMOnlineHelp
                 ' funChgResSortShow looks it up by name.
                 dsData.Tables.Add(dtControlDetail)
             Catch ex As Exception
-                ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
+                ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
                 Exit Sub
             Finally
                 If Not dv Is Nothing Then
@@ -602,7 +602,7 @@ Public Class frmCOMOnlineHelp
             ' If no table bound to the designer grid, it is hidden so it takes no visible space.
             If iugResult.iMESUltraGrid.DataSource Is Nothing Then Me.iugResult.Visible = False
         Catch ex As Exception
-            ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
+            ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
             Exit Sub
         Finally
             dv.Dispose()
@@ -617,13 +617,13 @@ Public Class frmCOMOnlineHelp
 
 #Region "changing resource and sort ,at last shown on form"
     ''' <summary>
-    ''' intGridItem is -999 only for the FormInfo call. blnGridHasbeen is ByRef so the caller
+    ''' intGridItem is defInteger only for the FormInfo call. blnGridHasbeen is ByRef so the caller
     ''' remembers that iugResult is taken.
     ''' </summary>
     Private Sub funChgResSortShow(ByVal dtControlInfo As DataTable, _
                                   ByVal strPassTableName As String, _
                                   ByRef blnGridHasbeen As Boolean, _
-                                  Optional ByVal intGridItem As Integer = -999)
+                                  Optional ByVal intGridItem As Integer = defInteger)
         ' Empty or missing tables produce no grid at all.
         If dsData.Tables.Item(strPassTableName) Is Nothing OrElse dsData.Tables.Item(strPassTableName).Rows.Count = 0 Then Exit Sub
         Dim dt As New DataTable
@@ -678,7 +678,7 @@ Public Class frmCOMOnlineHelp
                     AddHandler iugResult.iMESUltraGrid_InitializeLayOut, AddressOf iMESUltraGrid_InitializeLayOut
                     iugResult.iMESUltraGrid.DataSource = dv
 
-                    If intGridItem = -999 Then
+                    If intGridItem = defInteger Then
                         iugResult.Name = strModuleFormName(1)
                     Else
                         iugResult.Name = dsControlsInfo.Tables.Item("TotalGridInfo").Select("Sequence=" & intGridItem)(0).Item("GridControlName")
@@ -689,7 +689,7 @@ Public Class frmCOMOnlineHelp
                 AddHandler iugResult.iMESUltraGrid_InitializeLayOut, AddressOf iMESUltraGrid_InitializeLayOut
                 iugResult.iMESUltraGrid.DataSource = dv
 
-                If intGridItem = -999 Then
+                If intGridItem = defInteger Then
                     iugResult.Name = strModuleFormName(1)
                 Else
                     iugResult.Name = dsControlsInfo.Tables.Item("TotalGridInfo").Select("Sequence=" & intGridItem)(0).Item("GridControlName")
@@ -752,7 +752,7 @@ Public Class frmCOMOnlineHelp
                 End If
             End If
         Catch ex As Exception
-            ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
+            ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
             Exit Sub
         Finally
             dt.Dispose()
@@ -814,7 +814,7 @@ Public Class frmCOMOnlineHelp
                 End If
             Next
         Catch ex As Exception
-            ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
+            ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
         End Try
         Return dtTemp
     End Function
@@ -1038,7 +1038,7 @@ Public Class frmCOMOnlineHelp
                 End If
             End With
         Catch ex As Exception
-            ExceptionManager.iMESShowDialog("0000-899999", ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
+            ExceptionManager.iMESShowDialog(defWinErrCode, ex.Message, ex.StackTrace, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, ExceptionManager.UserErrorDefaultButton.Button1, "")
             Exit Sub
         Finally
             colControl = Nothing
