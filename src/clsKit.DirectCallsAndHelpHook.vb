@@ -36,10 +36,10 @@ Partial Public Class clsKit
             Dim objImporter As New System.Web.Services.Description.ServiceDescriptionImporter
             objImporter.AddServiceDescription(objSchema, "", "")
 
-            Dim objamespace As New System.CodeDom.CodeNamespace
+            Dim objNamespace As New System.CodeDom.CodeNamespace
             Dim objCompileUnit As New CodeDom.CodeCompileUnit
-            objCompileUnit.Namespaces.Add(objamespace)
-            objImporter.Import(objamespace, objCompileUnit)
+            objCompileUnit.Namespaces.Add(objNamespace)
+            objImporter.Import(objNamespace, objCompileUnit)
 
             Dim objParas As New CompilerParameters
             objParas.GenerateExecutable = False
@@ -64,12 +64,12 @@ Partial Public Class clsKit
                 Throw New Exception(strb.ToString)
             End If
 
-            Dim objAssemnly As Reflection.Assembly
+            Dim objAssembly As Reflection.Assembly
 
-            objAssemnly = objResults.CompiledAssembly
+            objAssembly = objResults.CompiledAssembly
             ' The type name comes from funGetClassName(url). The lookup ignores case and throws if
             ' the type is absent.
-            Dim objType As Type = objAssemnly.GetType(objName, True, True)
+            Dim objType As Type = objAssembly.GetType(objName, True, True)
             Dim obj As Object = Activator.CreateInstance(objType)
 
             Dim minfo As System.Reflection.MethodInfo = Nothing
@@ -284,19 +284,17 @@ Partial Public Class clsKit
         Dim xmld As New XmlDocument
         Dim strschema, strvalue As String
         Dim sr As System.IO.StringReader
-        Dim Req, Para, strRtn, ErrCode As String
-        Dim dtsRtn As DataSet = New DataSet
-        Dim ErrMsg As String
+        Dim Req, Para, strRequest, strResponse As String
         Try
             Req = CombineXMLIdentity(gComputerName, gUserNo, GetNow)
 
             Para = CombineXMLParameter("activemodule", "ActiveModule", "String", CInput(ActiveModule), "")
 
-            strRtn = CombineXMLRequest(Req, Para)
+            strRequest = CombineXMLRequest(Req, Para)
 
-            ErrCode = InvokeSrv("wsSYS.LoadSysActiveModule", strRtn)
+            strResponse = InvokeSrv("wsSYS.LoadSysActiveModule", strRequest)
 
-            xmld.LoadXml(ErrCode)
+            xmld.LoadXml(strResponse)
 
             If ChkExecutionSuccess(xmld) = True Then
                 Dim ds As DataSet = New DataSet
@@ -572,21 +570,21 @@ Partial Public Class clsKit
 
             For count1 = 0 To dtTemp.Rows.Count - 1
                 Tabarray = dtTemp.Rows(count1)("TempTabIndex").ToString.Split(",")
-                Dim TabCusord As Double = 0
+                Dim TabOrder As Double = 0
                 Count2 = 0
                 ' Count3 is the power slot and Count2 the path position. A shorter path stops when
                 ' its entries run out, which leaves its lower digits zero.
                 For Count3 = aryCount - 1 To 0 Step -1
                     If Count2 <= aryCount - 1 Then
 
-                        TabCusord = TabCusord + CDbl(Tabarray(Count2)) * (10 ^ (2 * Count3))
+                        TabOrder = TabOrder + CDbl(Tabarray(Count2)) * (10 ^ (2 * Count3))
                     Else
                         Exit For
                     End If
                     Count2 = Count2 + 1
                     If Tabarray.Length = Count2 Then Exit For
                 Next
-                dtTemp.Rows(count1)("ControlTabIndex") = TabCusord
+                dtTemp.Rows(count1)("ControlTabIndex") = TabOrder
             Next
 
             Return dtTemp

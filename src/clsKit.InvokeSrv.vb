@@ -146,26 +146,26 @@ Partial Public Class clsKit
                 Dim StartPosition As Integer = 1
                 Dim strCodeType As String
                 Dim strCodeTypeValue As String
-                Dim tmpStarPosition As Integer = 1
-                While tmpStarPosition <> 0
+                Dim tmpStartPosition As Integer = 1
+                While tmpStartPosition <> 0
                     ' Each pass copies the text up to the next placeholder and moves StartPosition
                     ' past its "%]". Example: "Lot [%LOT_ID%] done" gives "Lot " and the value of
                     ' LOT_ID on the first pass, then " done" on the last.
-                    tmpStarPosition = InStr(StartPosition, strMessage, "[%", CompareMethod.Text)
-                    If tmpStarPosition = 0 Then
+                    tmpStartPosition = InStr(StartPosition, strMessage, "[%", CompareMethod.Text)
+                    If tmpStartPosition = 0 Then
                         strText = strText & Mid$(strMessage, StartPosition)
                     Else
-                        Dim tmpEndPosition As Integer = InStr(tmpStarPosition + 2, strMessage, "%]", CompareMethod.Text)
+                        Dim tmpEndPosition As Integer = InStr(tmpStartPosition + 2, strMessage, "%]", CompareMethod.Text)
                         ' An opening "[%" with no closing "%]" ends the scan, and the rest of the
                         ' message is kept literally, including that "[%".
                         If tmpEndPosition = 0 Then
                             strText = strText & Mid$(strMessage, StartPosition)
-                            tmpStarPosition = 0
+                            tmpStartPosition = 0
                         Else
-                            Dim tmpIntPosition As Integer = InStr(tmpStarPosition + 2, strMessage, "[%", CompareMethod.Text)
-                            If tmpIntPosition = 0 OrElse tmpIntPosition > tmpEndPosition Then
-                                strText = strText & Mid$(strMessage, StartPosition, tmpStarPosition - StartPosition)
-                                strCodeType = Mid$(strMessage, tmpStarPosition + 2, tmpEndPosition - tmpStarPosition - 2)
+                            Dim tmpNextStartPosition As Integer = InStr(tmpStartPosition + 2, strMessage, "[%", CompareMethod.Text)
+                            If tmpNextStartPosition = 0 OrElse tmpNextStartPosition > tmpEndPosition Then
+                                strText = strText & Mid$(strMessage, StartPosition, tmpStartPosition - StartPosition)
+                                strCodeType = Mid$(strMessage, tmpStartPosition + 2, tmpEndPosition - tmpStartPosition - 2)
                                 Try
                                     ' Keys are upper-cased before lookup and ResourceManager
                                     ' matches names case-sensitively by default. The resource file
@@ -186,15 +186,15 @@ Partial Public Class clsKit
                                 StartPosition = tmpEndPosition + 2
                             Else
 
-                                Dim tmpStrPosition As Integer
+                                Dim tmpNearestStartPosition As Integer
                                 ' When another "[%" opens before this "%]", the innermost
                                 ' placeholder is used, which is the last "[%" before the "%]".
                                 ' Everything before it is copied as plain text, including the
                                 ' earlier "[%". Example: "a [%x [%Y%] b" becomes "a [%x ", then
                                 ' the value of Y, then " b".
-                                tmpStrPosition = InStrRev(strMessage, "[%", tmpEndPosition, CompareMethod.Text)
-                                strText = strText & Mid$(strMessage, StartPosition, tmpStrPosition - StartPosition)
-                                strCodeType = Mid$(strMessage, tmpStrPosition + 2, tmpEndPosition - tmpStrPosition - 2)
+                                tmpNearestStartPosition = InStrRev(strMessage, "[%", tmpEndPosition, CompareMethod.Text)
+                                strText = strText & Mid$(strMessage, StartPosition, tmpNearestStartPosition - StartPosition)
+                                strCodeType = Mid$(strMessage, tmpNearestStartPosition + 2, tmpEndPosition - tmpNearestStartPosition - 2)
                                 Try
                                     strCodeTypeValue = MyResourceManager.GetString(strCodeType.ToUpper)
                                 Catch ex As Exception

@@ -252,15 +252,14 @@ Partial Public Class clsKit
                                             Next
                                         End If
 
-                                        Dim iFocusRowIndex As String = ""
-                                        If funUseUltraGridRowValueOnlineHelp(colCtrls(nIdx1).Parent.Parent, iFocusRowIndex) Then
+                                        Dim strFocusColumnName As String = ""
+                                        If funUseUltraGridRowValueOnlineHelp(colCtrls(nIdx1).Parent.Parent, strFocusColumnName) Then
                                             If colCtrls(nIdx1).Parent.Parent.iMESUltraGrid.ActiveRow IsNot Nothing Then
                                                 ' The "_V" name matches the GridControlName given to
                                                 ' the value table, so the help form can find the row
-                                                ' value under it. The second argument comes back
-                                                ' holding a column name, not a row index.
+                                                ' value under it.
                                                 strFocusName += "," & colCtrls(nIdx1).Parent.Parent.Name & "_V"
-                                                strFocusName += "," & colCtrls(nIdx1).Parent.Parent.iMESUltraGrid.ActiveRow.Cells(iFocusRowIndex).Value
+                                                strFocusName += "," & colCtrls(nIdx1).Parent.Parent.iMESUltraGrid.ActiveRow.Cells(strFocusColumnName).Value
                                             End If
                                         End If
                                     Else
@@ -528,12 +527,12 @@ Partial Public Class clsKit
                                 Next
                             End If
 
-                            Dim objaa As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
+                            Dim objAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
                             ' The type is looked up under the assembly name. If it is not found,
                             ' CreateInstance gives Nothing and no window is shown.
-                            Dim aaa As Form = CType(objaa.CreateInstance(objaa.GetName.Name & ".frmCOMOnlineHelp"), Form)
+                            Dim frmHelp As Form = CType(objAssembly.CreateInstance(objAssembly.GetName.Name & ".frmCOMOnlineHelp"), Form)
 
-                            If aaa IsNot Nothing Then
+                            If frmHelp IsNot Nothing Then
 
                                 Dim strFormInfo As String = sModule + "," + sFunction + "," + strTarget
                                 ' The first two parts are module and form. The rest come from
@@ -545,15 +544,15 @@ Partial Public Class clsKit
                                 ' {"grdA_V","123"}. An empty string passes Nothing.
                                 Dim arrFocusName() As String = CType(IIf(String.IsNullOrEmpty(strFocusName), Nothing, strFocusName.Trim(CChar(",")).Split(CChar(","))), String())
 
-                                Dim aaaType As Type = aaa.GetType
+                                Dim frmHelpType As Type = frmHelp.GetType
                                 ' The fields are set by name through reflection, so renaming them
                                 ' in the help form only fails at run time. They are set before
                                 ' Show so the form's Load can read them.
-                                aaaType.InvokeMember("strModuleFormName", Reflection.BindingFlags.SetField, Nothing, aaa, New Object() {arrFormInfo})
-                                aaaType.InvokeMember("dsControlsInfo", Reflection.BindingFlags.SetField, Nothing, aaa, New Object() {dsControlInfo})
-                                aaaType.InvokeMember("strFocusName", Reflection.BindingFlags.SetField, Nothing, aaa, New Object() {arrFocusName})
-                                aaaType = Nothing
-                                aaa.Show()
+                                frmHelpType.InvokeMember("strModuleFormName", Reflection.BindingFlags.SetField, Nothing, frmHelp, New Object() {arrFormInfo})
+                                frmHelpType.InvokeMember("dsControlsInfo", Reflection.BindingFlags.SetField, Nothing, frmHelp, New Object() {dsControlInfo})
+                                frmHelpType.InvokeMember("strFocusName", Reflection.BindingFlags.SetField, Nothing, frmHelp, New Object() {arrFocusName})
+                                frmHelpType = Nothing
+                                frmHelp.Show()
                             End If
 
                             colCtrls = Nothing
@@ -570,7 +569,7 @@ Partial Public Class clsKit
                             dsControlInfo = Nothing
                             objFormNameDT.Dispose()
                             objFormNameDT = Nothing
-                            objaa = Nothing
+                            objAssembly = Nothing
 
                         End If
                     Catch ex As Exception

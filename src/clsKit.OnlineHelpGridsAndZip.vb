@@ -82,8 +82,7 @@ Partial Public Class clsKit
                             ' instead.
                             dt = dv.ToTable
                         ElseIf TypeOf uGrid.iMESUltraGrid.DataSource Is DataTable Then
-                            Dim t As DataTable = uGrid.iMESUltraGrid.DataSource
-                            dt = t
+                            dt = uGrid.iMESUltraGrid.DataSource
                         ElseIf TypeOf uGrid.iMESUltraGrid.DataSource Is DataSet Then
                             Dim ds As DataSet = uGrid.iMESUltraGrid.DataSource
                             dt = ds.Tables(0)
@@ -252,8 +251,8 @@ Partial Public Class clsKit
                         Dim uri As Uri = PackUriHelper.CreatePartUri(New Uri(relativePath, UriKind.Relative))
                         Dim part As PackagePart = pkg.CreatePart(uri, "", CompressionOption.Maximum)
 
-                        Using intputFile As FileStream = New FileStream(f, FileMode.Open, FileAccess.Read)
-                            intputFile.CopyTo(part.GetStream())
+                        Using inputFile As FileStream = New FileStream(f, FileMode.Open, FileAccess.Read)
+                            inputFile.CopyTo(part.GetStream())
                         End Using
                     Next
 
@@ -365,8 +364,8 @@ Partial Public Class clsKit
             ' When not overriding, existing files are skipped silently, and UnCompressFile still
             ' returns True.
             If Not blnOverride AndAlso File.Exists(strFile) Then Exit Sub
-            Using abc As FileStream = New FileStream(strFile, FileMode.Create)
-                pkgPart.GetStream().CopyTo(abc)
+            Using outputFile As FileStream = New FileStream(strFile, FileMode.Create)
+                pkgPart.GetStream().CopyTo(outputFile)
             End Using
         End Sub
     End Class

@@ -79,8 +79,7 @@ Partial Public Class clsKit
             If Not PmyKeyTexts.Length < 1 Then PmyKeyTexts = PmyKeyTexts.Remove(PmyKeyTexts.Length - 1, 1)
             dvData.Sort = PmyKeyTexts
 
-            i = dvData.Find(TmpVals)
-            Return i
+            Return dvData.Find(TmpVals)
         Catch ex As Exception
             ' -1 stands both for "not found" from Find and for any error, so the two cannot be
             ' told apart.
@@ -279,7 +278,7 @@ ExitSearch:
         Return objResults
     End Function
 
-    Private Shared Function funGetResouceValueText(ByVal sourceFile As String, ByVal pKey As String, ByRef pResValue As String) As Boolean
+    Private Shared Function funGetResourceValueText(ByVal sourceFile As String, ByVal pKey As String, ByRef pResValue As String) As Boolean
         Dim blnResult As Boolean = False
         Dim rs As System.Resources.ResourceSet = Nothing
         Try
@@ -320,32 +319,30 @@ ExitSearch:
 
             '取得資源檔的數量
             Dim i As Integer = 0
-            Dim b As Int16
-            b = New DirectoryInfo(pResourcePath).GetFiles(strResourceBaseName & ".resources*", SearchOption.TopDirectoryOnly).Count
+            Dim intFileCount As Int16
+            intFileCount = New DirectoryInfo(pResourcePath).GetFiles(strResourceBaseName & ".resources*", SearchOption.TopDirectoryOnly).Count
 
-            ' The array holds every matching file except the base one, so it has b - 1 slots. With
-            ' no match (b = 0) nothing is loaded, oResourceManager keeps its incoming value and
-            ' the function still returns True.
-            If b = 1 Then
+            ' The array holds every matching file except the base one, so it has intFileCount - 1
+            ' slots. With no match (intFileCount = 0) nothing is loaded, oResourceManager keeps its
+            ' incoming value and the function still returns True.
+            If intFileCount = 1 Then
                 oResourceDictionary = Nothing
-            ElseIf b > 1 Then
-                ReDim oResourceDictionary(0 To b - 2)
+            ElseIf intFileCount > 1 Then
+                ReDim oResourceDictionary(0 To intFileCount - 2)
             End If
 
             '依檔案名稱排序 Lexicographic
-            For Each sAllResourceFunction As String In (From x As String In My.Computer.FileSystem.GetFiles( _
+            For Each sResourceFile As String In (From x As String In My.Computer.FileSystem.GetFiles( _
                                                             pResourcePath, FileIO.SearchOption.SearchTopLevelOnly, strResourceBaseName & ".resources*") _
                                                    Order By x Descending Select x)
-                Dim intSlashPos As Integer = sAllResourceFunction.LastIndexOf("\")
-                Dim sFilename As String = sAllResourceFunction.Substring(intSlashPos + 1)
                 ' Files are sorted in descending order. The plain base file is a prefix of every
                 ' other match, so it sorts last and is the one loaded through the ResourceManager.
-                ' Example: base, ".resources1" and ".resources2" give b = 3. Then "2" goes to slot
-                ' 0, "1" to slot 1, and the base file goes to the manager.
-                If i = b - 1 Then
+                ' Example: base, ".resources1" and ".resources2" give intFileCount = 3. Then "2" goes
+                ' to slot 0, "1" to slot 1, and the base file goes to the manager.
+                If i = intFileCount - 1 Then
                     oResourceManager = ResourceManager.CreateFileBasedResourceManager(strResourceBaseName, pResourcePath, Nothing)
                 Else
-                    oResourceDictionary(i) = funReadResourceFile_Dictionary(sAllResourceFunction)
+                    oResourceDictionary(i) = funReadResourceFile_Dictionary(sResourceFile)
                 End If
                 i += 1
             Next
@@ -360,7 +357,6 @@ ExitSearch:
 
     Private Shared Function funGetResourceManager_Text(ByVal pKey As String, ByRef oResourceManager As System.Resources.ResourceManager, ByRef oResourceDictionary As Dictionary(Of String, String)()) As String
         Dim sResult As String = ""
-        Dim blnResult As Boolean = False
 
         Try
             sResult = ResourceFileHanlder.GetGlobalResValue(pKey)

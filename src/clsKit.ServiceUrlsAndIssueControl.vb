@@ -541,8 +541,8 @@ Partial Public Class clsKit
         ' gives "Lot " + text for LOT + " held".
         If InStr(ErrorName, "[%", CompareMethod.Text) > 0 Then
             'mode :Run
-            Dim tmp As Resources.ResourceManager = Nothing
-            Dim language_zzz() As Dictionary(Of String, String) = Nothing
+            Dim resManager As Resources.ResourceManager = Nothing
+            Dim ResourceHashTbl() As Dictionary(Of String, String) = Nothing
             Dim res As String
             Dim iLastBegin As Integer = 1
             Dim iBegin As Integer = 1
@@ -569,9 +569,9 @@ Partial Public Class clsKit
 
                             itemName = Mid(ErrorName, iBegin + 2, KeyEnd - iBegin - 2)
                             Try
-                                ' tmp and language_zzz start as Nothing, and the same pair is
-                                ' passed for every key of this message.
-                                res = funGetResourceManager_Text(itemName.ToUpper, tmp, language_zzz)
+                                ' resManager and ResourceHashTbl start as Nothing, and the same pair
+                                ' is passed for every key of this message.
+                                res = funGetResourceManager_Text(itemName.ToUpper, resManager, ResourceHashTbl)
                             Catch ex As Exception
                                 res = itemName
                             End Try
@@ -593,7 +593,7 @@ Partial Public Class clsKit
 
                             itemName = Mid(ErrorName, KeyBeginRev + 2, KeyEnd - KeyBeginRev - 2)
                             Try
-                                res = funGetResourceManager_Text(itemName.ToUpper, tmp, language_zzz)
+                                res = funGetResourceManager_Text(itemName.ToUpper, resManager, ResourceHashTbl)
                             Catch ex As Exception
                                 res = itemName
                             End Try
@@ -608,9 +608,9 @@ Partial Public Class clsKit
                     End If
                 End If
             End While
-            tmp = Nothing
+            resManager = Nothing
 
-            language_zzz = Nothing
+            ResourceHashTbl = Nothing
         End If
 
         ' The result is "CODE : text" when the code has a resource entry, then a line break, then

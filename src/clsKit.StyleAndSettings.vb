@@ -57,18 +57,18 @@ Partial Public Class clsKit
                         ' the icon, the title key and the version.
                         Dim Icon_Button As String = mFuncCat
 
-                        Dim ClientAssemdy As [Assembly] = [Assembly].GetExecutingAssembly
+                        Dim KitAssembly As [Assembly] = [Assembly].GetExecutingAssembly
                         ' Icons come from this kit's own resources, not from the form's assembly.
                         ' If the stream is not found, ResourceSet throws and the rest of this
                         ' form's setup is skipped.
-                        Using stream As Stream = ClientAssemdy.GetManifestResourceStream(ClientAssemdy.GetName.Name & ".Resources.resources")
+                        Using stream As Stream = KitAssembly.GetManifestResourceStream(KitAssembly.GetName.Name & ".Resources.resources")
                             Using reader As New ResourceSet(stream)
                                 If reader.GetObject(Icon_Button) IsNot Nothing Then
                                     CType(objControl, System.Windows.Forms.Form).Icon = CType(reader.GetObject(Icon_Button), Icon)
                                 End If
                             End Using
                         End Using
-                        ClientAssemdy = Nothing
+                        KitAssembly = Nothing
                         '----End Dft_FuncID()
 
                         'Current PgmID
@@ -539,8 +539,7 @@ Partial Public Class clsKit
     ''' non-IPv6, non-169.254 address wins, and "" is returned when none qualifies.
     ''' </summary>
     Public Shared Function funGetFirstIPAddress() As String
-        Dim ipList As String = ""
-        Dim addr = ipList
+        Dim addr As String = ""
         Try
             Dim n() As Net.NetworkInformation.NetworkInterface = Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
             For i = 0 To n.Length - 1

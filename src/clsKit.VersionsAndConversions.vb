@@ -180,19 +180,19 @@ Partial Public Class clsKit
     End Function
 
     Public Shared Function GetClientVersion(ByRef pCallingAssembly As Assembly) As String
-        Dim truVersion As String = ""
+        Dim strVersion As String = ""
         Try
             Dim fnvi As FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(pCallingAssembly.Location)
-            truVersion = fnvi.FileVersion
+            strVersion = fnvi.FileVersion
         Catch ex As Exception
             Throw ex
         Finally
-            GetClientVersion = truVersion
+            GetClientVersion = strVersion
         End Try
     End Function
 
     Public Shared Function GetServerVersion() As String
-        Dim truVersion As String = ""
+        Dim strVersion As String = ""
         Try
             ' The server is asked only when the client runs from an http base folder. Otherwise ""
             ' is returned, and ChkVersion then shows no warning.
@@ -202,8 +202,6 @@ Partial Public Class clsKit
             Dim SoapUrl As String = "http://tempuri.org/MESSmartClient/wsExecutingSource/GetAssemblyVersion"
             ' The service is expected in the same folder the client was loaded from.
             Dim URL As String = AppDomain.CurrentDomain.BaseDirectory + "wsExecutingSource.asmx"
-            Dim strSoapNS As String = SoapUrl.Substring(0, SoapUrl.LastIndexOf("/") + 1)
-            Dim strSoapAction As String = SoapUrl.Substring(SoapUrl.LastIndexOf("/") + 1)
             Dim req As HttpWebRequest = WebRequest.Create(URL)
             req.Method = "POST"
             req.ContentType = "text/xml; charset=utf-8"
@@ -228,13 +226,13 @@ Partial Public Class clsKit
 
             'Get return content
             Dim intPos As Integer = rtntext.IndexOf("<GetAssemblyVersionResult>") + "<GetAssemblyVersionResult>".Length
-            truVersion = rtntext.Substring(intPos, rtntext.Length - intPos)
-            intPos = truVersion.IndexOf("</GetAssemblyVersionResult>")
-            truVersion = truVersion.Substring(0, intPos)
+            strVersion = rtntext.Substring(intPos, rtntext.Length - intPos)
+            intPos = strVersion.IndexOf("</GetAssemblyVersionResult>")
+            strVersion = strVersion.Substring(0, intPos)
         Catch ex As Exception
         Finally
-            ' Any network or parse failure leaves truVersion at "", because the Catch is empty.
-            GetServerVersion = truVersion
+            ' Any network or parse failure leaves strVersion at "", because the Catch is empty.
+            GetServerVersion = strVersion
         End Try
     End Function
 
@@ -261,11 +259,11 @@ Partial Public Class clsKit
             xtw.Flush()
 
             Dim bb As [Byte]() = ms.GetBuffer()
-            Dim utd8 As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
+            Dim utf8Decoder As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
             Dim cc As [Char]() = New [Char](bb.Length) {}
             ' The three bytes of the UTF-8 BOM are skipped, and only the written part of the
             ' buffer is decoded.
-            Dim intCount As Integer = utd8.GetChars(bb, 3, CInt(ms.Length) - 3, cc, 0)
+            Dim intCount As Integer = utf8Decoder.GetChars(bb, 3, CInt(ms.Length) - 3, cc, 0)
             strReturn = New [String](cc, 0, intCount)
 
             xtw.Close()

@@ -264,14 +264,14 @@ Partial Public Class clsKit
             ByRef PrintName As String, _
             ByRef PrintPort As String) As String
 
-        Dim rtnString100 As String
+        Dim rtnString As String
         If PrintName = "" And PrintPort = "" Then
-            rtnString100 = "<?xml version=""1.0"" encoding=""utf-8""?>" & _
+            rtnString = "<?xml version=""1.0"" encoding=""utf-8""?>" & _
                     "<LABEL><PRINT_VAR><LABEL_TYPE>" & Label_Name & "</LABEL_TYPE>" & _
                     "<LABEL_PATH/><PRINTER_NAME/><PRINTER_PORT/>" & _
                     "<PRINT_CNT>" & Print_Qty & "</PRINT_CNT></PRINT_VAR> "
         Else
-            rtnString100 = "<?xml version=""1.0"" encoding=""utf-8""?>" & _
+            rtnString = "<?xml version=""1.0"" encoding=""utf-8""?>" & _
                     "<LABEL><PRINT_VAR><LABEL_TYPE>" & Label_Name & "</LABEL_TYPE>" & _
                     "<LABEL_PATH/><PRINTER_NAME>" & PrintName & "</PRINTER_NAME>" & _
                     "<PRINTER_PORT>" & PrintPort & " </PRINTER_PORT>" & _
@@ -279,12 +279,12 @@ Partial Public Class clsKit
         End If
 
         If strParameter <> "" Then
-            rtnString100 &= "<VAR>" & strParameter & "</VAR>"
+            rtnString &= "<VAR>" & strParameter & "</VAR>"
         End If
 
-        rtnString100 &= "</LABEL>"
+        rtnString &= "</LABEL>"
 
-        Return rtnString100
+        Return rtnString
 
     End Function
 
@@ -1022,13 +1022,9 @@ Partial Public Class clsKit
                     ByVal value As String) As Boolean
 
         Dim rtnSuccess As Boolean = False
-        Dim objRequestElement As XmlElement = Nothing
 
 
         Try
-
-            objRequestElement = CType(pXmlDoc.SelectSingleNode("/request/parameter"), XmlElement)
-
 
             rtnSuccess = CombineAddXML_Add(pXmlDoc, name, type, value)
 
