@@ -53,7 +53,7 @@ Public Class frmCOMOnlineHelp
 #End Region
 
 #Region "form_load"
-    Private Sub frmColumnHelp_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmCOMOnlineHelp_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Cursor.Current = Cursors.WaitCursor
         strAppResources = Application.StartupPath
         ' Network-deployed installs write the extracted attachment under the user's APPDATA
@@ -62,7 +62,7 @@ Public Class frmCOMOnlineHelp
             strAppResources = System.Environment.GetEnvironmentVariable("APPDATA") + "\zalriLor\MESSeries"
         End If
         ' Grids must all exist before funChangeGridStyle measures, stacks and scrolls them.
-        funMainExcution()
+        funMainExecution()
         funChangeGridStyle()
         Call clsKit.ExeChangeResource(Me, gLanguageMode)
         Call clsKit.ExeGroupControlPriv(Me, PrivFunNo, "Null")
@@ -197,8 +197,8 @@ Public Class frmCOMOnlineHelp
                     dynamicLbl.Name = "lblFormDesc"
 
                     strCompleteTypeName = "System.Windows.Forms.RichTextBox"
-                    Dim TyproRich As Type = Reflection.Assembly.GetAssembly(GetType(RichTextBox)).GetType(strCompleteTypeName)
-                    Me.rtxDynamic = Activator.CreateInstance(TyproRich)
+                    Dim TypeRichTextBox As Type = Reflection.Assembly.GetAssembly(GetType(RichTextBox)).GetType(strCompleteTypeName)
+                    Me.rtxDynamic = Activator.CreateInstance(TypeRichTextBox)
                     pnlOnlineHelp.Controls.Add(rtxDynamic)
                     ' Resizes the box to its content, so with ScrollBars set to None the whole
                     ' text still shows.
@@ -292,8 +292,6 @@ Public Class frmCOMOnlineHelp
     Private Function LoadTableDesc(ByVal dtControlInfo As DataTable, ByVal strAssignTableName As String, ByVal strControlName As String) As Integer
         LoadTableDesc = -1
         Dim strColumn As String
-        Dim blnHasLoad As Boolean = False
-        Dim blnCreateTable As Boolean = False
         Dim strTableName As String
         ' Any table of this name is removed here before every exit. This lets funGetFormOrEmpty
         ' add its own table under the same name.
@@ -557,7 +555,7 @@ Public Class frmCOMOnlineHelp
     ''' intSumTop starts at the designer grid's top, and every created control is stacked below it.
     ''' Only a service failure in the first two loads stops here, since caught exceptions return 0.
     ''' </summary>
-    Private Sub funMainExcution()
+    Private Sub funMainExecution()
         Dim dtControlInfo As DataTable
         Dim dv As DataView
         Dim dr() As DataRow
@@ -724,14 +722,14 @@ Public Class frmCOMOnlineHelp
                 Else
                     iugResult.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
                     Dim strCompleteTypeName As String = "iMESUltraGrid.iMESUltraGridControl"
-                    Dim Type As Type = Reflection.Assembly.GetAssembly(GetType(iMESUltraGridControl)).GetType(strCompleteTypeName)
+                    Dim TypeGrid As Type = Reflection.Assembly.GetAssembly(GetType(iMESUltraGridControl)).GetType(strCompleteTypeName)
                     ' The new grid takes its left edge and width from iugResult. Its top and
                     ' height are set later in funChangeGridStyle.
-                    Dim iMESUltraGird As iMESUltraGridControl = Activator.CreateInstance(Type)
-                    iMESUltraGird.ShowStatusBar = False
-                    pnlOnlineHelp.Controls.Add(iMESUltraGird)
-                    AddHandler iMESUltraGird.iMESUltraGrid_InitializeLayOut, AddressOf iMESUltraGrid_InitializeLayOut
-                    With iMESUltraGird
+                    Dim iugDynamic As iMESUltraGridControl = Activator.CreateInstance(TypeGrid)
+                    iugDynamic.ShowStatusBar = False
+                    pnlOnlineHelp.Controls.Add(iugDynamic)
+                    AddHandler iugDynamic.iMESUltraGrid_InitializeLayOut, AddressOf iMESUltraGrid_InitializeLayOut
+                    With iugDynamic
                         .Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
                         .Left = Me.iugResult.Left
                         .Width = Me.iugResult.Width
@@ -747,7 +745,7 @@ Public Class frmCOMOnlineHelp
                             .Name = "iug" + .Name.Substring(intPrefixLength)
                         End If
                     End With
-                    iMESUltraGird.iMESUltraGrid.DataSource = dv
+                    iugDynamic.iMESUltraGrid.DataSource = dv
 
                 End If
             End If
@@ -880,7 +878,7 @@ Public Class frmCOMOnlineHelp
     End Sub
 
     ''' <summary>
-    ''' Runs after funMainExcution, so intSumTop already sits below the description text and every
+    ''' Runs after funMainExecution, so intSumTop already sits below the description text and every
     ''' grid is bound.
     ''' </summary>
     Private Sub funChangeGridStyle()
@@ -932,7 +930,6 @@ Public Class frmCOMOnlineHelp
                         ' Only grids whose name ends in "_V" take highlights from strFocusName.
                         If colControl(.i).Name.EndsWith("_V") Then
                             If Not strFocusName Is Nothing Then
-                                Dim strCompare As String = ""
                                 For k As Integer = 0 To strFocusName.Length - 1 Step 2
                                     If k > strFocusName.Length - 1 Then
                                         Exit For
