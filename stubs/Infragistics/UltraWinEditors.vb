@@ -102,7 +102,7 @@ Namespace Infragistics.Win.UltraWinEditors
             End Get
             Set(ByVal value As Integer)
                 If value < -1 OrElse value >= Items.Count Then Throw New ArgumentOutOfRangeException("value")
-                Select_(value)
+                SelectIndex(value)
             End Set
         End Property
 
@@ -136,7 +136,7 @@ Namespace Infragistics.Win.UltraWinEditors
             RaiseEvent ValueChanged(Me, e)
         End Sub
 
-        Private Sub Select_(ByVal index As Integer)
+        Private Sub SelectIndex(ByVal index As Integer)
             If index = _index Then Return
             _filling = True
             _combo.SelectedIndex = index
@@ -162,16 +162,16 @@ Namespace Infragistics.Win.UltraWinEditors
         End Sub
 
         Private Sub _list_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles _list.Changed
-            Refill(SelectedItem_Safe())
+            Refill(ListedSelectedItem())
         End Sub
 
-        Private Function SelectedItem_Safe() As ValueListItem
+        Private Function ListedSelectedItem() As ValueListItem
             If _index >= 0 AndAlso _index < _combo.Items.Count Then Return CType(_combo.Items(_index), ValueListItem)
             Return Nothing
         End Function
 
         Private Sub _combo_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _combo.SelectedIndexChanged
-            If Not _filling Then Select_(_combo.SelectedIndex)
+            If Not _filling Then SelectIndex(_combo.SelectedIndex)
         End Sub
         Private Sub _combo_TextUpdate(ByVal sender As Object, ByVal e As EventArgs) Handles _combo.TextUpdate
             If Not _filling AndAlso _index = -1 Then OnValueChanged(EventArgs.Empty)
