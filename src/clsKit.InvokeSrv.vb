@@ -69,7 +69,6 @@ Partial Public Class clsKit
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Shared Function TransformModuleNo(ByVal pModuleNo As String) As String
-        Dim iModuleNo As String = pModuleNo
         Dim rtnModuleNo As String = ""
         ' "WP" and "BR" both map to "WIP", so the long names are not unique and the mapping cannot
         ' be reversed.
@@ -84,7 +83,7 @@ Partial Public Class clsKit
             ' hit wins. So "EP" gives "EQP", "P" gives "PRD" from the first P entry, and an empty
             ' code gives "ISU" from the first entry.
             rtnModuleNo = Array.Find(TmpValue, _
-                   Function(TmpItem As String) TmpItem.StartsWith(iModuleNo))
+                   Function(TmpItem As String) TmpItem.StartsWith(pModuleNo))
             ' With no match, Array.Find returns Nothing, which VB compares equal to "", so Nothing
             ' is returned rather than "". A Nothing code makes StartsWith throw, and "" is
             ' returned.

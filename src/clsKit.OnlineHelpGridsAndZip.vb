@@ -136,10 +136,10 @@ Partial Public Class clsKit
 
             Public Shared Function GetKeyState(ByVal key As Keys) As KeyStateInfo
                 Dim vkey As Integer = CInt(key)
-                ' Keys.Alt is a modifier flag, not a virtual-key code, so it is swapped for 18,
-                ' the Alt virtual key that GetKeyState expects. Every other Keys value is passed
-                ' through unchanged.
-                If key = Keys.Alt Then vkey = 18
+                ' Keys.Alt is a modifier flag, not a virtual-key code, so it is swapped for
+                ' Keys.Menu, the Alt virtual key that GetKeyState expects. Every other Keys value
+                ' is passed through unchanged.
+                If key = Keys.Alt Then vkey = Keys.Menu
                 Dim keyState As Short = GetKeyState(vkey)
                 Dim lowWord As Integer = Low(keyState)
                 Dim highWord As Integer = High(keyState)
